@@ -1,0 +1,75 @@
+Partial Class frmModello
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents grpModello As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents tabModello As Janus.Windows.UI.Tab.UITab
+    Friend WithEvents UiTabPageDati As Janus.Windows.UI.Tab.UITabPage
+    Friend WithEvents UiTabPageFA As Janus.Windows.UI.Tab.UITabPage
+    Friend WithEvents UiTabPageSA As Janus.Windows.UI.Tab.UITabPage
+    Friend WithEvents UiTabPageBL As Janus.Windows.UI.Tab.UITabPage
+    Friend WithEvents UiTabPageFE As Janus.Windows.UI.Tab.UITabPage
+
+    Friend WithEvents UiGroupBox1 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents grpTipoModello As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents lblANNO As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents UiGroupBox5 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents lblRagioneSociale As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents lblPartitaIVA As System.Windows.Forms.Label
+    Friend WithEvents UiGroupBox7 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents lblFA As System.Windows.Forms.Label
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents grpDettaglio4 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents grpDettaglio1 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents grpDettaglio2 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents grpDettaglio3 As Janus.Windows.EditControls.UIGroupBox
+
+    Friend WithEvents rptcFE As Janus.Windows.GridEX.GridEX
+    Friend WithEvents rptcFA As Janus.Windows.GridEX.GridEX
+    Friend WithEvents rptcSA As Janus.Windows.GridEX.GridEX
+    Friend WithEvents rptcBL As Janus.Windows.GridEX.GridEX
+    Friend WithEvents UiGroupBox15 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents lblFA001 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents UiGroupBox16 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents UiGroupBox17 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents lblBL003_1 As System.Windows.Forms.Label
+    Friend WithEvents Label26 As System.Windows.Forms.Label
+    Friend WithEvents UiGroupBox18 As Janus.Windows.EditControls.UIGroupBox
+    Friend WithEvents lblFE004_1 As System.Windows.Forms.Label
+    Friend WithEvents Label33 As System.Windows.Forms.Label
+    Friend WithEvents smallImageListStandard As System.Windows.Forms.ImageList
+    Friend WithEvents uiCommandManagerStandard As Janus.Windows.UI.CommandBars.UICommandManager
+    Friend WithEvents BottomRebar1 As Janus.Windows.UI.CommandBars.UIRebar
+    Friend WithEvents UiCommandBarMenu As Janus.Windows.UI.CommandBars.UICommandBar
+    Friend WithEvents UiCommandBarBottoni As Janus.Windows.UI.CommandBars.UICommandBar
+    Friend WithEvents TopRebar1 As Janus.Windows.UI.CommandBars.UIRebar
+    Friend WithEvents LeftRebar1 As Janus.Windows.UI.CommandBars.UIRebar
+    Friend WithEvents RightRebar1 As Janus.Windows.UI.CommandBars.UIRebar
+    Friend WithEvents File1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents Lista1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdSalva2 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents File As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdSalva1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents Lista As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdSalva As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdAnnulla As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdElimina As Janus.Windows.UI.CommandBars.UICommand
+    Protected WithEvents printDocument As Janus.Windows.GridEX.GridEXPrintDocument
+    Friend WithEvents ttGriglie As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdInserisci As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdInserisci2 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents Separator1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdInserisci1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdModifica1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdElimina2 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdModifica As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdModifica2 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents cmdElimina1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents Tabelle1 As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents Tabelle As Janus.Windows.UI.CommandBars.UICommand
+    Friend WithEvents UiContextMenuRighi As Janus.Windows.UI.CommandBars.UIContextMenu
+End Class
