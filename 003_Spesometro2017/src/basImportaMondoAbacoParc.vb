@@ -30,7 +30,7 @@ Module basImportaMondoAbacoParc
     On Error GoTo Errore
 
 
-    If Not ApriDBMondoAbaco() Then
+    If Not ApriDBMondoAbacoParcellazione() Then
       Exit Sub
     End If
 
@@ -1077,7 +1077,7 @@ SaltaADelaPartita4:
       MsgBox("Importazione terminata.", vbInformation, "Importazione dati dettaglio Abaco")
     End If
 
-    ' This closes the shared connection opened by ApriDBMondoAbaco. Every import opens it again at
+    ' This closes the shared connection opened by ApriDBMondoAbacoParcellazione. Every import opens it again at
     ' the start.
     BaseMondoAbacoParcellazione.Close()
 
@@ -1101,7 +1101,7 @@ Errore:
 
     On Error GoTo Errore
 
-    If Not ApriDBMondoAbaco() Then
+    If Not ApriDBMondoAbacoParcellazione() Then
       Exit Sub
     End If
 

@@ -31,7 +31,7 @@ Public Class frmAbout
             ' The priority is saved only when the entered key matches; otherwise the stored level
             ' stays unchanged, and the form closes either way.
             If stringa = "LIVEUPDATE" Then
-                SaveSetting("ZallaFenLiveUpdate", "Spesometro2017", "Priorità", CStr(sldPriorita.Value))
+                SaveSetting("MondoAbacoLiveUpdate", "Spesometro2017", "Priorità", CStr(sldPriorita.Value))
                 MsgBox("Variazione priorità accettata", MsgBoxStyle.Information, "Priorità")
             Else
                 MsgBox("Variazione priorità NON accettata", MsgBoxStyle.Exclamation, "Priorità")
@@ -57,7 +57,7 @@ Public Class frmAbout
     Private Sub frmAbout_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim priorita As String
 
-        priorita = GetSetting("ZallaFenLiveUpdate", "Spesometro2017", "Priorità")
+        priorita = GetSetting("MondoAbacoLiveUpdate", "Spesometro2017", "Priorità")
 
         ' A missing setting reads back as an empty string, so level 10 becomes the default for
         ' both the slider and the label.

@@ -60,10 +60,10 @@ Public Class frmImportAziendaAbaco
             ' The connection is closed here, and Importa reopens it.
             BaseAbaco.Close()
         End If
-        If ApriDBZallaFen() = True Then
+        If ApriDBMondoAbaco() = True Then
             Dim RegAziende As New ADODB.Recordset
             Dim RegAnagrafiche As New ADODB.Recordset
-            RegAziende.Open("SELECT * FROM Aziende", BaseZallaFenFatturazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+            RegAziende.Open("SELECT * FROM Aziende", BaseMondoAbacoFatturazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
             While RegAziende.EOF = False
                 Dim Riga As Janus.Windows.GridEX.GridEXRow
                 Riga = rptcListaAziende.AddItem
@@ -92,12 +92,12 @@ Public Class frmImportAziendaAbaco
             End While
 
             RegAziende.Close()
-            BaseZallaFenFatturazione.Close()
+            BaseMondoAbacoFatturazione.Close()
         End If
-        If ApriDBZallaFenParcellazione() = True Then
+        If ApriDBMondoAbacoParcellazione() = True Then
             Dim RegAziende As New ADODB.Recordset
             Dim RegAnagrafiche As New ADODB.Recordset
-            RegAziende.Open("SELECT * FROM Aziende", BaseZallaFenParcellazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+            RegAziende.Open("SELECT * FROM Aziende", BaseMondoAbacoParcellazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
             While RegAziende.EOF = False
                 Dim Riga As Janus.Windows.GridEX.GridEXRow
                 Riga = rptcListaAziende.AddItem
@@ -126,7 +126,7 @@ Public Class frmImportAziendaAbaco
             End While
 
             RegAziende.Close()
-            BaseZallaFenParcellazione.Close()
+            BaseMondoAbacoParcellazione.Close()
         End If
     End Sub
     ''' <summary>
@@ -206,7 +206,7 @@ Public Class frmImportAziendaAbaco
             Next
             BaseAbaco.Close()
         End If
-        If ApriDBZallaFen() = True Then
+        If ApriDBMondoAbaco() = True Then
             For Indice = 0 To rptcListaAziende.RowCount - 1
                 rptcListaAziende.Row = Indice
                 RigaSelezionata = rptcListaAziende.SelectedItems(0).GetRow
@@ -216,7 +216,7 @@ Public Class frmImportAziendaAbaco
                         ' Here CodiceAna is matched as a number through Val, unlike the quoted
                         ' text match used for the accounting database. For example, Val("12A")
                         ' gives 12, and non-numeric text gives 0.
-                        RegistrazioneImportaFatture.Open("SELECT * FROM AZIENDE WHERE CodiceAna=" & Val(RigaSelezionata.Cells(3).Value) & "", BaseZallaFenFatturazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+                        RegistrazioneImportaFatture.Open("SELECT * FROM AZIENDE WHERE CodiceAna=" & Val(RigaSelezionata.Cells(3).Value) & "", BaseMondoAbacoFatturazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
                         ' If no company matches, nothing is saved for this row.
                         If RegistrazioneImportaFatture.EOF = False Then
                             Dim RagioneSociale As String = ""
@@ -237,16 +237,16 @@ Public Class frmImportAziendaAbaco
                     End If
                 End If
             Next
-            BaseZallaFenFatturazione.Close()
+            BaseMondoAbacoFatturazione.Close()
         End If
-        If ApriDBZallaFenParcellazione() = True Then
+        If ApriDBMondoAbacoParcellazione() = True Then
             For Indice = 0 To rptcListaAziende.RowCount - 1
                 rptcListaAziende.Row = Indice
                 RigaSelezionata = rptcListaAziende.SelectedItems(0).GetRow
                 If RigaSelezionata.Cells.Item(0).Value = True Then
                     If RigaSelezionata.Cells.Item(6).Value = "X" Then
                         Dim RegistrazioneImportaFatture As New ADODB.Recordset
-                        RegistrazioneImportaFatture.Open("SELECT * FROM AZIENDE WHERE CodiceAna=" & Val(RigaSelezionata.Cells(3).Value) & "", BaseZallaFenParcellazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+                        RegistrazioneImportaFatture.Open("SELECT * FROM AZIENDE WHERE CodiceAna=" & Val(RigaSelezionata.Cells(3).Value) & "", BaseMondoAbacoParcellazione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
                         If RegistrazioneImportaFatture.EOF = False Then
                             Dim RagioneSociale As String = ""
                             RagioneSociale = UCase(RegistrazioneImportaFatture.Fields("RagioneSociale").Value)
@@ -261,7 +261,7 @@ Public Class frmImportAziendaAbaco
                     End If
                 End If
             Next
-            BaseZallaFenParcellazione.Close()
+            BaseMondoAbacoParcellazione.Close()
         End If
         Exit Sub
 L0:

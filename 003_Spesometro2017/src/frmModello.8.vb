@@ -213,14 +213,14 @@ Partial Public Class frmModello
 
                     If rmID = 0 Then
 
-                        If AziendaJalvevio Then
+                        If AziendaAbaco Then
                             ' The Jalvevio import is offered only when the program-folder setting
                             ' under AbaAziendale\Costanti is non-empty.
                             If GetSetting("AbaAziendale", "Costanti", "CartellaProgramma", "") <> "" Then
                                 If MsgBox("Vuoi importare i quadri da Jalvevio Enterprise?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Jalvevio Enterprise") = MsgBoxResult.Yes Then
                                     ' The form is made visible before the import starts.
                                     Me.Visible = True
-                                    ImportaJalvevio(TipoDati_A_D_BL_SE)
+                                    ImportaAbaco(TipoDati_A_D_BL_SE)
                                 End If
                             End If
                         End If
@@ -231,7 +231,7 @@ Partial Public Class frmModello
                             If TipoDati_A_D_BL_SE = "D" Then
                                 If MsgBox("Vuoi importare i quadri da Mondo Jalvevio Gestionale?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Jalvevio Enterprise") = MsgBoxResult.Yes Then
                                     Me.Visible = True
-                                    ImportaJalvevioGestionale(TipoDati_A_D_BL_SE)
+                                    ImportaAbacoGestionale(TipoDati_A_D_BL_SE)
                                 End If
                             Else
                                 MsgBox("Il programma importa solo i dati dei quadri analitici (FE - FR -NE - DF - FN - TU - SE)", MsgBoxStyle.Information, "Controllo:")
@@ -242,7 +242,7 @@ Partial Public Class frmModello
                             If TipoDati_A_D_BL_SE = "D" Then
                                 If MsgBox("Vuoi importare i quadri da Mondo Jalvevio Parcellazione?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Jalvevio Enterprise") = MsgBoxResult.Yes Then
                                     Me.Visible = True
-                                    ImportaJalvevioParcellazione(TipoDati_A_D_BL_SE)
+                                    ImportaAbacoParcellazione(TipoDati_A_D_BL_SE)
                                 End If
                             Else
                                 MsgBox("Il programma importa solo i dati dei quadri analitici (FE - FR -NE - DF - FN - TU - SE)", MsgBoxStyle.Information, "Controllo:")

@@ -9,7 +9,7 @@ Partial Public Class frmModello
         ' With no company selected, no query runs and the labels keep their design-time text.
         If CodAnaAzienda <> "" Then
             ' This only ever shows the command; nothing here hides it again.
-            If AziendaJalvevio Then uiCommandManagerStandard.Commands.Item("cmdImportDaJalvevio").Visible = Janus.Windows.UI.InheritableBoolean.True
+            If AziendaAbaco Then uiCommandManagerStandard.Commands.Item("cmdImportDaAbaco").Visible = Janus.Windows.UI.InheritableBoolean.True
             ' Doubling single quotes keeps a company code containing an apostrophe inside the SQL
             ' literal. Only the first row is read.
             Rec.Open("SELECT * FROM AB_AZIENDE WHERE CodiceAna='" & Replace(CodAnaAzienda, "'", "''") & "'", Base, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly)
