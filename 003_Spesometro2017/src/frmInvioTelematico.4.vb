@@ -96,7 +96,7 @@ Partial Public Class frmInvioTelematico
         If Trim(DData) <> "" Then
             'controllo se la data è valida
             If IsDate(DData) Then
-                FormattaDataFile = Year(DData) & Format(Month(DData), "00") & Format(Day(DData), "00")
+                FormattaDataFile = Year(DData) & Format(Month(DData), "00") & Format(DateAndTime.Day(DData), "00")
             Else
                 FormattaDataFile = "00000000"
             End If
