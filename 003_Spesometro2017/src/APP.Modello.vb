@@ -1,5 +1,4 @@
 Imports ADODB
-Imports System.Data.OleDb
 
 Partial Public Class frmModello
     Inherits System.Windows.Forms.Form
