@@ -1,0 +1,74 @@
+' Test helpers: a new Dati2017 database from the shipped schema, opened as frmStart opens it, and
+' answers to the program's message boxes, so that no test waits on a dialog.
+Imports System.Reflection
+Imports Mono.Data.Sqlite
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Ambiente
+    Public ReadOnly Radice As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Ambiente).Assembly.Location), "../../../../.."))
+    Public ReadOnly Messaggi As New List(Of String)
+    Private ReadOnly Risposte As New Queue(Of DialogResult)
+    Private WithEvents Orologio As Timer
+
+    ' Makes a database file from SQL statements (the shipped schema, or a source program's tables).
+    Public Function CreaDatabase(ByVal Sql As String, Optional ByVal File As String = Nothing) As String
+        If File Is Nothing Then File = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".mdb")
+        Using c As New SqliteConnection("Data Source=" & File)
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = Sql
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Return File
+    End Function
+
+    ' A new Dati2017 as Base, after Conversioni, as frmStart leaves it once the licence passes.
+    Public Function NuovaBase() As String
+        CartellaDtb = CreaDatabase(IO.File.ReadAllText(Path.Combine(Radice, "003_Spesometro2017/src/Dati2017.sql")))
+        ConnessioneVista = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CartellaDtb & ";Mode=ReadWrite|Share Deny None;Persist Security Info=False;"
+        Base = New ADODB.Connection
+        Base.ConnectionString = ConnessioneVista
+        Base.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Base.Open()
+        CodAnaAzienda = ""
+        Messaggi.Clear()
+        Risposte.Clear()
+        Assert.True(Conversioni())
+        Return CartellaDtb
+    End Function
+
+    ' One value of the first row a query gives on Base.
+    Public Function Valore(ByVal Sql As String) As Object
+        Dim Rs As New ADODB.Recordset
+        Rs.Open(Sql, Base, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly)
+        Valore = If(Rs.EOF, Nothing, Rs.Fields(0).Value)
+        Rs.Close()
+    End Function
+
+    ' The answers the next message boxes get, in order; without one a box gets its first button.
+    Public Sub Rispondi(ByVal ParamArray Scelte() As DialogResult)
+        For Each s In Scelte : Risposte.Enqueue(s) : Next
+        If Orologio Is Nothing Then Orologio = New Timer With {.Interval = 50, .Enabled = True}
+    End Sub
+
+    Private Sub Orologio_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Orologio.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name <> "MessageBoxForm" OrElse Not f.Visible Then Continue For
+            Dim t = f.GetType()
+            Messaggi.Add(CStr(t.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+            Dim Bottoni = CType(t.GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
+            f.DialogResult = If(Risposte.Count > 0, Risposte.Dequeue(), Bottoni(0).DialogResult)
+        Next
+    End Sub
+
+    ' Lets the forms handle their pending messages.
+    Public Sub Attendi(Optional ByVal Millisecondi As Integer = 200)
+        Dim Fine = Now.AddMilliseconds(Millisecondi)
+        Do While Now < Fine
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+End Module
