@@ -5,6 +5,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+export TEMP="${TEMP:-/tmp}"   # the printing writes its page files under %TEMP%
+mkdir -p ~/Desktop            # the prints and the formal-check log go on the Desktop
 EXE=003_Spesometro2017/src/bin/Debug/net48/Spesometro2017.exe
 [ -f "$EXE" ] || dotnet build Spesometro2017.sln
 mono stubs/ServizioAttivazioni/bin/Debug/net48/ServizioAttivazioni.exe & SERVICE=$!
