@@ -479,21 +479,21 @@ Public Class frmImportaFile
                                     ' error, which ends the whole import in the outer Catch.
                                     For iFor = 1 To 75
                                         'ID FA
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA001001" Then RsAPP.Fields("FA001").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FA001").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA002001" Then RsAPP.Fields("SA002").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("SA002").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003001" Then RsAPP.Fields("BL003_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("BL003_1").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003002" Then RsAPP.Fields("BL003_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("BL003_2").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003003" Then RsAPP.Fields("BL003_3").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("BL003_3").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA004001" Then RsAPP.Fields("FE004_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FE004_1").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA004002" Then RsAPP.Fields("FE004_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FE004_2").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA005001" Then RsAPP.Fields("FR005_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FR005_1").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA005002" Then RsAPP.Fields("FR005_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FR005_2").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA006001" Then RsAPP.Fields("NE006").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("NE006").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA007001" Then RsAPP.Fields("NR007").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("NR007").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA008001" Then RsAPP.Fields("DF008").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("DF008").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA009001" Then RsAPP.Fields("FN009").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("FN009").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA010001" Then RsAPP.Fields("SE010").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("SE010").Value = 0
-                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA011001" Then RsAPP.Fields("TU011").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16))) Else RsAPP.Fields("TU011").Value = 0
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA001001" Then RsAPP.Fields("FA001").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA002001" Then RsAPP.Fields("SA002").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003001" Then RsAPP.Fields("BL003_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003002" Then RsAPP.Fields("BL003_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA003003" Then RsAPP.Fields("BL003_3").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA004001" Then RsAPP.Fields("FE004_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA004002" Then RsAPP.Fields("FE004_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA005001" Then RsAPP.Fields("FR005_1").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA005002" Then RsAPP.Fields("FR005_2").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA006001" Then RsAPP.Fields("NE006").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA007001" Then RsAPP.Fields("NR007").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA008001" Then RsAPP.Fields("DF008").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA009001" Then RsAPP.Fields("FN009").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA010001" Then RsAPP.Fields("SE010").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
+                                        If Trim(Mid(ArrayRF(iFor), 1, 8)) = "TA011001" Then RsAPP.Fields("TU011").Value = CLng(Trim(Mid(ArrayRF(iFor), 9, 16)))
 
                                     Next
 

@@ -59,7 +59,7 @@ Public Module Ambiente
             Dim t = f.GetType()
             Messaggi.Add(CStr(t.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
             Dim Bottoni = CType(t.GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
-            f.DialogResult = If(Risposte.Count > 0, Risposte.Dequeue(), Bottoni(0).DialogResult)
+            If Risposte.Count > 0 Then f.DialogResult = Risposte.Dequeue() Else Bottoni(0).PerformClick()
         Next
     End Sub
 
