@@ -1,0 +1,117 @@
+' Printing: the filing's model and the commitment to transmit, as PDFs on the Desktop; missing templates.
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports Spesometro2017.My
+
+Public Class Stampa
+    Private Shared ReadOnly Scrivania As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
+
+    ' A row of Tabella given as name/value pairs, written through a Recordset on Base.
+    Private Shared Sub Riga(ByVal Tabella As String, ByVal ParamArray Campi() As Object)
+        Dim Rs As New ADODB.Recordset
+        Rs.Open("SELECT * FROM " & Tabella & " WHERE 0", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        Rs.AddNew()
+        For i = 0 To Campi.Length - 1 Step 2
+            Rs.Fields(Campi(i)).Value = Campi(i + 1)
+        Next
+        Rs.Update()
+        Rs.Close()
+    End Sub
+
+    Private Shared Sub Chiudi()
+        For Each f In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
+    End Sub
+
+    ' A company with an intermediary and an aggregated filing with an FA and an SA row, opened from
+    ' frmGestioneModello; the templates beside the database as start.sh puts them.
+    Private Shared Function Modello() As frmModello
+        Chiudi()
+        NuovaBase()
+        Dim Pagine = Path.Combine(Path.GetDirectoryName(CartellaDtb), "Modelli", "Pagine")
+        Directory.CreateDirectory(Pagine)
+        For Each p In Directory.GetFiles(Path.Combine(Radice, "001_DllModello2017/Modelli/Pagine"), "*.pdf")
+            File.Copy(p, Path.Combine(Pagine, Path.GetFileName(p)), True)
+        Next
+        SalvaAB_AZIENDE("01234567897", "01234567897", "620100", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "RSSMRA80A01H501U", "00000", "Studio Rossi", False, "", False, False)
+        Riga("AB_FRONTESPIZIO", "CodiceAna", CodAnaAzienda, "ANNO", "2016", "TIPOINVIO", "0", "TIPO_DATI", "A", "DATAIMPEGNO", "15/02/2017", "TIPO_IMPEGNO", "1")
+        Dim ID = Valore("SELECT MAX(ID) FROM AB_FRONTESPIZIO")
+        Riga("FA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "PIVA", "00000010215", "N_ATTIVE", 2, "ATTIVE_IMPONIBILE", 1234, "ATTIVE_IMPOSTA", 271)
+        Riga("SA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "CF", "VRDLGU70A01A944X", "N_OPERAZIONI", 1, "IMPORTO", 5678)
+        Dim g = MyProject.Forms.frmGestioneModello
+        g.Show()
+        Attendi()
+        g.optDATIAGGREGATI.Checked = True
+        Rispondi()
+        g.cmdSpesometro.PerformClick()
+        Attendi()
+        Return MyProject.Forms.frmModello
+    End Function
+
+    ' Clicks the command's item in the button bar's "Stampe" menu, answering No to the formal check
+    ' the save asks for; returns the text of each page of the PDF left on the Desktop as Nome.
+    Private Shared Function Stampa(ByVal f As frmModello, ByVal Chiave As String, ByVal Nome As String) As String()
+        Dim Pdf = Path.Combine(Scrivania, Nome)
+        File.Delete(Pdf)
+        Dim m = CType(f.GetType().GetProperty("uiCommandManagerStandard", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Janus.Windows.UI.CommandBars.UICommandManager)
+        Dim Voci = f.UiCommandBarBottoni.Items.OfType(Of ToolStripDropDownItem).SelectMany(Function(v) v.DropDownItems.Cast(Of ToolStripItem))
+        Messaggi.Clear()
+        Rispondi(DialogResult.No)
+        Voci.First(Function(v) v.Text = m.Commands(Chiave).Text).PerformClick()
+        Attendi()
+        Assert.True(f.Enabled)
+        Try
+            Dim p = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & Pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim Testo = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return Regex.Replace(Testo, "[ \n]+", " ").Split(ChrW(12)).Select(Function(t) t.Trim()).ToArray()
+        Finally
+            File.Delete(Pdf)
+        End Try
+    End Function
+
+    ' Template 1, the cover, the FA and SA pages, the totals; the save before printing counts the modules.
+    <Fact>
+    Public Sub StampaModello()
+        Dim f = Modello()
+        Dim p = Stampa(f, "cmdStampaModello", "Modello.pdf")
+        Assert.Equal(6, p.Length)
+        Assert.Equal("", p(0))
+        Assert.Contains("0 1 2 3 4 5 6 7 8 9 7 2016", p(1))
+        Assert.Contains("Alfa srl R S S M R A 8 0 A 0 1 H 5 0 1 U", p(1))
+        Assert.Contains("0 0 0 0 0 0 1 0 2 1 5 2 0 " & FormatNumber(1234, 0) & " 271", p(2))
+        Assert.Contains("V R D L G U 7 0 A 0 1 A 9 4 4 X 1 " & FormatNumber(5678, 0), p(3))
+        Assert.StartsWith("01234567897 0 0 0 0 0 0 0 1 1 1 0", p(4))
+        Assert.Equal("1|1", Valore("SELECT FA001||'|'||SA002 FROM AB_FRONTESPIZIO"))
+        Assert.Empty(Application.OpenForms.OfType(Of DllModello2017.frmAgg))
+        Chiudi()
+    End Sub
+
+    ' Two commitment pages with the intermediary and the company, the cover, the totals (FA001, SA002).
+    <Fact>
+    Public Sub StampaImpegno()
+        Dim p = Stampa(Modello(), "cmdStampaImpegno", "impegnoatrasmettere.pdf")
+        Assert.Equal(5, p.Length)
+        For i = 0 To 1
+            Assert.Equal("Studio Rossi RSSMRA80A01H501U 00000 Modello di Comunicazione Polivalente 2016 Alfa srl 01234567897 15/02/2017", p(i))
+        Next
+        Assert.Contains("Alfa srl R S S M R A 8 0 A 0 1 H 5 0 1 U", p(2))
+        Assert.StartsWith("01234567897 0 0 0 0 0 0 0 1 1 1 0", p(3))
+        Chiudi()
+    End Sub
+
+    ' The templates' check stops at the first missing page and names it; the commitment needs its own.
+    <Fact>
+    Public Sub ModelloMancante()
+        Dim Cartella = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Cartella)
+        For Each n In Enumerable.Range(1, 15).Where(Function(i) i <> 5)
+            File.Copy(Path.Combine(Radice, "001_DllModello2017/Modelli/Pagine", n & ".pdf"), Path.Combine(Cartella, n & ".pdf"))
+        Next
+        DllModello2017.basModulo.PathModelli = Cartella
+        Messaggi.Clear()
+        Rispondi()
+        Assert.False(New DllModello2017.clsModelloComunicazione2017().ControlloEsistezaModelli())
+        Assert.Equal({"File " & Cartella & "\5.pdf inesistente."}, Messaggi)
+        Assert.False(New DllModello2017.clsModelloImpegnoATrasmettere2017().ControlloEsistezaModelli())
+    End Sub
+End Class
