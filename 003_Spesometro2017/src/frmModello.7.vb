@@ -51,7 +51,7 @@ Partial Public Class frmModello
 
 
         ' Monthly periods store the month as entered; quarterly ones store "T" plus the quarter,
-        ' e.g. quarter 3 gives "T3". SE stores an empty MESE. Any other TipoDati_A_D_BL_SE value
+        ' e.g. quarter 3 gives "T3". SE, whose month is always chosen, stores it. Any other value
         ' leaves MESE as it was.
         Select Case TipoDati_A_D_BL_SE
             Case "A", "D", "BL"
@@ -61,7 +61,7 @@ Partial Public Class frmModello
                     rsModello.Fields("MESE").Value = "T" & udTrimestre.Text
                 End If
             Case "SE"
-                rsModello.Fields("MESE").Value = ""
+                rsModello.Fields("MESE").Value = udMese.Text
         End Select
 
         rsModello.Fields("TIPOINVIO").Value = TipoModello

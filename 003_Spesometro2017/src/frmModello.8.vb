@@ -47,6 +47,7 @@ Partial Public Class frmModello
             Else
                 mese = "01"
             End If
+            If optPeriodo1.Checked Then udMese.Text = mese
             ' Commitment type defaults to 1. A null TIPO_IMPEGNO keeps 1, and any stored value
             ' other than "1" selects type 2.
             optTIPO_IMPEGNO_1.Checked = True
