@@ -25,7 +25,10 @@ Public Module Ambiente
     End Function
 
     ' A new Dati2017 as Base, after Conversioni, as frmStart leaves it once the licence passes.
+    ' The forms a test left open are closed first; the culture is the one frmStart sets.
     Public Function NuovaBase() As String
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
         CartellaDtb = CreaDatabase(IO.File.ReadAllText(Path.Combine(Radice, "003_Spesometro2017/src/Dati2017.sql")))
         ConnessioneVista = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CartellaDtb & ";Mode=ReadWrite|Share Deny None;Persist Security Info=False;"
         Base = New ADODB.Connection
@@ -59,7 +62,9 @@ Public Module Ambiente
             Dim t = f.GetType()
             Messaggi.Add(CStr(t.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
             Dim Bottoni = CType(t.GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
-            If Risposte.Count > 0 Then f.DialogResult = Risposte.Dequeue() Else Bottoni(0).PerformClick()
+            If Risposte.Count = 0 Then Bottoni(0).PerformClick() : Continue For
+            ' Mono's message box closes through the handler of the button that was clicked.
+            t.GetMethod(Risposte.Dequeue().ToString() & "Click", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.IgnoreCase).Invoke(f, {Nothing, EventArgs.Empty})
         Next
     End Sub
 
