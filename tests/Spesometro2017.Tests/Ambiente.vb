@@ -42,10 +42,26 @@ Public Module Ambiente
         Return CartellaDtb
     End Function
 
-    ' One value of the first row a query gives on Base.
-    Public Function Valore(ByVal Sql As String) As Object
+    ' Runs SQL on the database of Base, with the values as parameters @p0, @p1 ...
+    Public Sub Esegui(ByVal Sql As String, ByVal ParamArray Valori() As Object)
+        Using c As New SqliteConnection("Data Source=" & CartellaDtb)
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = Sql
+                For i = 0 To Valori.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, Valori(i)) : Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ' One value of the first row a query gives on Base, with the values as ? parameters.
+    Public Function Valore(ByVal Sql As String, ByVal ParamArray Valori() As Object) As Object
+        Dim Cmd As New ADODB.Command With {.ActiveConnection = Base, .CommandText = Sql}
+        For Each v In Valori
+            Cmd.Parameters.Append(Cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, v))
+        Next
         Dim Rs As New ADODB.Recordset
-        Rs.Open(Sql, Base, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly)
+        Rs.Open(Cmd, , ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly)
         Valore = If(Rs.EOF, Nothing, Rs.Fields(0).Value)
         Rs.Close()
     End Function

@@ -132,10 +132,10 @@ Public Class Modelli
 
     ' A filing saved by SQL with the given rows, opened from frmGestioneModello.
     Private Shared Function ModelloSalvato(ByVal Tipo As String, ByVal ParamArray Righi() As String) As frmModello
-        Base.Execute("INSERT INTO AB_FRONTESPIZIO (CodiceAna, ANNO, MESE, TIPOINVIO, TIPO_DATI) VALUES ('" & CodAnaAzienda & "', '2016', '05', '0', '" & Tipo & "')")
+        Esegui("INSERT INTO AB_FRONTESPIZIO (CodiceAna, ANNO, MESE, TIPOINVIO, TIPO_DATI) VALUES (@p0, '2016', '05', '0', @p1)", CodAnaAzienda, Tipo)
         Dim ID = Valore("SELECT MAX(ID) FROM AB_FRONTESPIZIO")
         For Each r In Righi
-            Base.Execute(Replace(r, "(ID, ", "(ID, CodiceAna, ").Replace("VALUES (", "VALUES (" & ID & ", '" & CodAnaAzienda & "', "))
+            Esegui(Replace(r, "(ID, ", "(ID, CodiceAna, ").Replace("VALUES (", "VALUES (@p0, @p1, "), ID, CodAnaAzienda)
         Next
         Return Apri(Tipo)
     End Function
@@ -160,8 +160,8 @@ Public Class Modelli
         Assert.False(File.Exists(LogFile))
         Dim ID = CInt(Valore("SELECT ID FROM AB_FRONTESPIZIO WHERE TIPO_DATI='A' AND TIPOINVIO='0' AND FA=1 AND SA=1 AND FA001=1 AND SA002=1"))
         Assert.Equal(CStr(ID), f.lblID.Text)
-        Assert.Equal("1000|220|2", CStr(Valore("SELECT ATTIVE_IMPONIBILE || '|' || ATTIVE_IMPOSTA || '|' || N_ATTIVE FROM FA WHERE ID=" & ID & " AND PIVA='00000010215' AND PROGRESSIVO=1")))
-        Assert.Equal(5000, CInt(Valore("SELECT IMPORTO FROM SA WHERE ID=" & ID & " AND CF='RSSMRA80A01H501U'")))
+        Assert.Equal("1000|220|2", CStr(Valore("SELECT ATTIVE_IMPONIBILE || '|' || ATTIVE_IMPOSTA || '|' || N_ATTIVE FROM FA WHERE ID=? AND PIVA='00000010215' AND PROGRESSIVO=1", ID)))
+        Assert.Equal(5000, CInt(Valore("SELECT IMPORTO FROM SA WHERE ID=? AND CF='RSSMRA80A01H501U'", ID)))
         Rispondi(DialogResult.No)
         Comando(f, "cmdCambiaModello")
         Attendi()
@@ -231,10 +231,10 @@ Public Class Modelli
         Rispondi(DialogResult.No)
         Comando(f, "cmdSalva")
         Dim ID = f.lblID.Text
-        Assert.Equal({1, 0, 1, 1, 1, 1, 1, 1}, {"FE", "NE", "DF", "FR", "NR", "FN", "TU", "SE"}.Select(Function(q) CInt(Valore("SELECT COUNT(*) FROM " & q & " WHERE ID=" & ID))))
-        Assert.Equal("200|44", CStr(Valore("SELECT IMPORTO || '|' || IMPOSTA FROM FE WHERE ID=" & ID)))
-        Assert.Equal("X", CStr(Valore("SELECT CONFERMA_IMPORTO FROM FR WHERE ID=" & ID)))
-        Assert.Equal(CLng(Valore("SELECT ID_ANA FROM SE WHERE ID=" & ID)), CLng(Valore("SELECT ID FROM _ANA_CLI_FOR WHERE DENOMINAZIONE='Delta SA' AND STATO_ESTERO_SEDE_LEGALE='004'")))
+        Assert.Equal({1, 0, 1, 1, 1, 1, 1, 1}, {"FE", "NE", "DF", "FR", "NR", "FN", "TU", "SE"}.Select(Function(q) CInt(Valore("SELECT COUNT(*) FROM " & q & " WHERE ID=?", ID))))
+        Assert.Equal("200|44", CStr(Valore("SELECT IMPORTO || '|' || IMPOSTA FROM FE WHERE ID=?", ID)))
+        Assert.Equal("X", CStr(Valore("SELECT CONFERMA_IMPORTO FROM FR WHERE ID=?", ID)))
+        Assert.Equal(CLng(Valore("SELECT ID_ANA FROM SE WHERE ID=?", ID)), CLng(Valore("SELECT ID FROM _ANA_CLI_FOR WHERE DENOMINAZIONE='Delta SA' AND STATO_ESTERO_SEDE_LEGALE='004'")))
     End Sub
 
     <Fact>
@@ -535,7 +535,7 @@ Public Class Modelli
             Assert.True(a.IsDisposed)
             Assert.Equal("0", GetSetting("MondoAbacoLiveUpdate", "Spesometro2017", "Priorità"))
             ' read back by basModulo: priority 0 checks for updates even on a day already checked
-            Base.Execute("INSERT INTO _COSTANTI (CODICE, DESCRIZIONE) VALUES ('AGGIORNAMENTO', '" & CStr(CDate(FormatDateTime(Now, DateFormat.ShortDate))) & "')")
+            Esegui("INSERT INTO _COSTANTI (CODICE, DESCRIZIONE) VALUES ('AGGIORNAMENTO', @p0)", CStr(CDate(FormatDateTime(Now, DateFormat.ShortDate))))
             DeleteSetting("MondoAbacoLiveUpdate", "InfoProgramma")
             ControlloAggiornamentoSito(True)
             Assert.Equal("Spesometro2017", GetSetting("MondoAbacoLiveUpdate", "InfoProgramma", "NomeProgramma"))

@@ -38,11 +38,11 @@ Public Class Trasferimenti
     End Sub
 
     ' A company saved as frmGestioneModello saves it, then a new filing of the given data type opened from it.
-    ' Sql (with {0} for the company code) adds stored data first.
+    ' Sql (with @p0 for the company code) adds stored data first.
     Private Shared Function ApriModello(ByVal TipoDati As String, Optional ByVal Sql As String = "") As frmModello
         NuovaBase()
         SalvaAB_AZIENDE("01234567897", "01234567897", "62.01.00", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
-        If Sql <> "" Then Base.Execute(String.Format(Sql, CodAnaAzienda))
+        If Sql <> "" Then Esegui(Sql, CodAnaAzienda)
         Dim g = Moduli.frmGestioneModello
         g.Show()
         Attendi()
@@ -133,8 +133,8 @@ Public Class Trasferimenti
     ' A stored filing's FE section printed (preview pages) and exported to the file chosen in the save dialog.
     <Fact>
     Public Sub StampaEdEsporta()
-        Dim m = ApriModello("D", "INSERT INTO AB_FRONTESPIZIO (ID, CodiceAna, TIPOINVIO, TIPO_DATI) VALUES (7, '{0}', '0', 'D'); " &
-                            "INSERT INTO FE (ID, CodiceAna, PROGRESSIVO, PARTITA_IVA, N_DOC, IMPORTO, IMPOSTA) VALUES (7, '{0}', 1, '01234567897', 'F12', 1000, 220), (7, '{0}', 2, '00000010215', 'F13', 500, 110)")
+        Dim m = ApriModello("D", "INSERT INTO AB_FRONTESPIZIO (ID, CodiceAna, TIPOINVIO, TIPO_DATI) VALUES (7, @p0, '0', 'D'); " &
+                            "INSERT INTO FE (ID, CodiceAna, PROGRESSIVO, PARTITA_IVA, N_DOC, IMPORTO, IMPOSTA) VALUES (7, @p0, 1, '01234567897', 'F12', 1000, 220), (7, @p0, 2, '00000010215', 'F13', 500, 110)")
         Assert.Equal(2, m.rptcFE.RowCount)
         m.tabModello.SelectedIndex = 4
         GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m.tabModello, {New MouseEventArgs(MouseButtons.Left, 1, 10, 5, 0)})
@@ -354,7 +354,7 @@ Public Class Trasferimenti
         Dim A1 = CodAnaAzienda
         CodAnaAzienda = ""
         SalvaAB_AZIENDE("00000010215", "00000010215", "620100", "", "", "", False, "", "", "", "", "", "", "Beta spa", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
-        Base.Execute("INSERT INTO AB_FRONTESPIZIO (CodiceAna, TIPOINVIO, TIPO_DATI, INVIATO) VALUES ('" & A1 & "','0','D',0), ('" & A1 & "','0','A',1), ('" & CodAnaAzienda & "','0','BL',0)")
+        Esegui("INSERT INTO AB_FRONTESPIZIO (CodiceAna, TIPOINVIO, TIPO_DATI, INVIATO) VALUES (@p0,'0','D',0), (@p0,'0','A',1), (@p1,'0','BL',0)", A1, CodAnaAzienda)
         Dim a = Moduli.frmInputAzienda
         a.Show()
         Attendi()
@@ -399,7 +399,7 @@ Public Class Trasferimenti
         Dim Ripristina = Imposta(Aggiornamento.Concat({"Spesometro2017|Costanti|LimiteRecordXFile|2"}).ToArray())
         Try
             Dim t = ApriInvio()
-            For i = 1 To 25 : Base.Execute("INSERT INTO FE (ID, PROGRESSIVO) VALUES (1, " & i & ")") : Next
+            For i = 1 To 25 : Esegui("INSERT INTO FE (ID, PROGRESSIVO) VALUES (1, @p0)", i) : Next
             t.cmbCF.SelectedValue = "RSSMRA80A01H501U"
             t.rptcListaModelli.GetDataRows()(0).Cells(0).Value = True
             t.cmdTelematico.PerformClick()
