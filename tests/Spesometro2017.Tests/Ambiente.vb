@@ -1,7 +1,8 @@
-' Test helpers: a new Dati2017 database from the shipped schema, opened as frmStart opens it, and
-' answers to the program's message boxes, so that no test waits on a dialog.
+' Test helpers: a new Dati2017 database from the shipped schema, opened as frmStart opens it, answers to
+' the program's message boxes and steps on its dialogs, so that no test waits on one; a user's clicks.
 Imports System.Reflection
 Imports Mono.Data.Sqlite
+Imports Spesometro2017.My
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -10,6 +11,10 @@ Public Module Ambiente
     Public ReadOnly Messaggi As New List(Of String)
     Private ReadOnly Risposte As New Queue(Of DialogResult)
     Private WithEvents Orologio As Timer
+    Private ReadOnly Passi As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
+    Private ReadOnly InCorso As New List(Of Form)
+    Private ReadOnly Aperte As New Dictionary(Of Form, Integer)
+    Public Errore As Exception
 
     ' Makes a database file from SQL statements (the shipped schema, or a source program's tables).
     Public Function CreaDatabase(ByVal Sql As String, Optional ByVal File As String = Nothing) As String
@@ -24,10 +29,22 @@ Public Module Ambiente
         Return File
     End Function
 
+    ' Closes what a test left open, without the forms' own closing logic, and drops its pending dialog
+    ' steps; then throws the failure of a dialog step, if there was one.
+    Public Sub Chiudi()
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
+        Passi.Clear()
+        Aperte.Clear()
+        Dim e = Errore
+        Errore = Nothing
+        If e IsNot Nothing Then Throw e
+    End Sub
+
     ' A new Dati2017 as Base, after Conversioni, as frmStart leaves it once the licence passes.
     ' The forms a test left open are closed first; the culture is the one frmStart sets.
     Public Function NuovaBase() As String
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
+        Errore = Nothing
+        Chiudi()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
         CartellaDtb = CreaDatabase(IO.File.ReadAllText(Path.Combine(Radice, "003_Spesometro2017/src/Dati2017.sql")))
         ConnessioneVista = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CartellaDtb & ";Mode=ReadWrite|Share Deny None;Persist Security Info=False;"
@@ -82,6 +99,100 @@ Public Module Ambiente
             ' Mono's message box closes through the handler of the button that was clicked.
             t.GetMethod(Risposte.Dequeue().ToString() & "Click", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.IgnoreCase).Invoke(f, {Nothing, EventArgs.Empty})
         Next
+        ' The first dialog step on the form it fits; a dialog no step waits for is closed after 3 s, as a failure.
+        For Each b In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal AndAlso x.GetType().Name <> "MessageBoxForm").ToList()
+            If InCorso.Contains(b) OrElse Passi.Any(Function(p) p.Key(b)) Then Continue For
+            Dim n = 0
+            Aperte.TryGetValue(b, n)
+            Aperte(b) = n + 1
+            If n < 60 Then Continue For
+            If Errore Is Nothing Then Errore = New Exception("Dialog left open: " & b.Name)
+            b.Close()
+        Next
+        If Passi.Count = 0 Then Return
+        Dim a = Passi(0)
+        Dim d = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso a.Key(x))
+        If d Is Nothing Then Return
+        Passi.RemoveAt(0)
+        InCorso.Add(d)
+        d.BeginInvoke(New MethodInvoker(Sub()
+                                            Try
+                                                a.Value.Invoke(d)
+                                            Catch ex As Exception
+                                                If Errore Is Nothing Then Errore = ex
+                                                d.Close()
+                                            Finally
+                                                InCorso.Remove(d)
+                                            End Try
+                                        End Sub))
+    End Sub
+
+    ' Runs Azione on the next form T shown modally (a dialog the program opens), or on the next form Quale picks.
+    ' Azione's failure closes the dialog and is thrown by Chiudi.
+    Public Sub Quando(Of T As Form)(ByVal Azione As Action(Of T), Optional ByVal Quale As Func(Of Form, Boolean) = Nothing)
+        Passi.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(If(Quale, Function(x) TypeOf x Is T AndAlso x.Modal), Sub(f) Azione(CType(f, T))))
+        Rispondi()
+    End Sub
+
+    ' Clicks the menu or toolbar item of a command of the form's uiCommandManagerStandard, found by its caption,
+    ' with the answers for the message boxes it shows.
+    Public Sub Comando(ByVal f As Form, ByVal Chiave As String, ByVal ParamArray Risposte() As DialogResult)
+        Dim m = CType(f.GetType().GetProperty("uiCommandManagerStandard", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Janus.Windows.UI.CommandBars.UICommandManager)
+        Dim Testo = m.Commands(Chiave).Text
+        Dim Voci = f.Controls.Find("UiCommandBarBottoni", True).Concat(f.Controls.Find("UiCommandBarMenu", True)).SelectMany(Function(b) CType(b, ToolStrip).Items.Cast(Of ToolStripItem)).ToList()
+        Dim i = 0
+        Do While i < Voci.Count
+            Dim d = TryCast(Voci(i), ToolStripDropDownItem)
+            If d IsNot Nothing Then Voci.AddRange(d.DropDownItems.Cast(Of ToolStripItem))
+            i += 1
+        Loop
+        Rispondi(Risposte)
+        Dim Voce = Voci.First(Function(v) v.Text = Testo AndAlso TypeOf v IsNot ToolStripSeparator)
+        Assert.True(Voce.Enabled, Chiave)
+        Voce.PerformClick()
+        Attendi(100)
+    End Sub
+
+    ' frmGestioneModello's cmdSpesometro for an ordinary filing of a data type (A, D, BL, SE), with the answers for its message boxes.
+    Friend Function Apri(ByVal Tipo As String, ByVal ParamArray Risposte() As DialogResult) As frmModello
+        Dim g = MyProject.Forms.frmGestioneModello
+        g.Show()
+        Attendi()
+        Select Case Tipo
+            Case "A" : g.optDATIAGGREGATI.Checked = True
+            Case "D" : g.optDATIANALITICI.Checked = True
+            Case "BL" : g.optBL.Checked = True
+            Case "SE" : g.optSE.Checked = True
+        End Select
+        Rispondi(Risposte)
+        g.cmdSpesometro.PerformClick()
+        Attendi()
+        Return MyProject.Forms.frmModello
+    End Function
+
+    ' A user's click on a section's tab of frmModello.
+    Friend Sub Scheda(ByVal f As frmModello, ByVal Quadro As Integer)
+        f.tabModello.SelectedIndex = Quadro
+        GetType(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.tabModello, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+    End Sub
+
+    ' A user's double-click on a grid row.
+    Public Sub DoppioClic(ByVal g As Janus.Windows.GridEX.GridEX, ByVal Riga As Integer)
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g.Controls(0), {New DataGridViewCellEventArgs(0, Riga)})
+    End Sub
+
+    ' A user's click on the button of the form named Nome.
+    Public Sub Premi(ByVal f As Form, ByVal Nome As String)
+        CType(f.Controls.Find(Nome, True)(0), Button).PerformClick()
+    End Sub
+
+    ' A new company saved as frmGestioneModello saves it, with an intermediary or linked to other programs (its code there 1).
+    Public Sub NuovaAzienda(Optional ByVal CF As String = "01234567897", Optional ByVal RS As String = "Alfa srl", Optional ByVal Intermediario As String = "",
+                            Optional ByVal NumeroCaf As String = "", Optional ByVal NomeIntermediario As String = "",
+                            Optional ByVal Abaco As Boolean = False, Optional ByVal Gestionale As Boolean = False, Optional ByVal Parcellazione As Boolean = False)
+        CodAnaAzienda = ""
+        SalvaAB_AZIENDE(CF, CF, "620100", "", "", "", False, "", "", "", "", "", "", RS, "", "", "", "", "", "", "", "", "", "", "",
+                        Intermediario, NumeroCaf, NomeIntermediario, Abaco, If(Abaco Or Gestionale Or Parcellazione, "1", ""), Gestionale, Parcellazione)
     End Sub
 
     ' Lets the forms handle their pending messages.

@@ -1,45 +1,7 @@
 ' Companies: the list at start, master data, activity code lookup, open, delete, import.
-Imports System.Reflection
 Imports Spesometro2017.My
 
 Public Class Aziende
-
-    Private Shared Sub NuovaAzienda(ByVal CF As String, ByVal RS As String)
-        CodAnaAzienda = ""
-        SalvaAB_AZIENDE(CF, CF, "62.01.00", "", "", "", False, "", "", "", "", "", "", RS, "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
-    End Sub
-
-    ' Closes what an earlier test left open, without the forms' own closing logic.
-    Private Shared Sub Chiudi()
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
-    End Sub
-
-    ' Runs Azione on the modal dialog T once it shows (the program opens it with ShowDialog).
-    Private Shared Errore As Exception
-    Private Shared Sub Durante(Of T As Form)(ByVal Azione As Action(Of T))
-        Errore = Nothing
-        Dim Tm As New Timer With {.Interval = 50}
-        AddHandler Tm.Tick, Sub()
-                                Dim d = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
-                                If d Is Nothing Then Return
-                                Tm.Dispose()
-                                Try
-                                    Attendi()
-                                    Azione(d)
-                                Catch ex As Exception
-                                    Errore = ex
-                                    d.Close()
-                                End Try
-                            End Sub
-        Tm.Start()
-    End Sub
-
-    ' A user's double-click on a grid row.
-    Private Shared Sub DoppioClick(ByVal g As Janus.Windows.GridEX.GridEX, ByVal Riga As Integer)
-        GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g.Controls(0), {New DataGridViewCellEventArgs(0, Riga)})
-    End Sub
 
     Private Shared Function Conta(ByVal Tabella As String) As Integer
         Return CInt(Valore("SELECT COUNT(*) FROM " & Tabella))
@@ -48,7 +10,7 @@ Public Class Aziende
     <Fact>
     Public Sub ElencoAllAvvio()
         NuovaBase()
-        NuovaAzienda("01234567897", "Alfa srl")
+        NuovaAzienda()
         NuovaAzienda("00000010215", "Beta spa")
         Dim f As New frmInputAzienda
         f.Show()
@@ -86,7 +48,6 @@ Public Class Aziende
     ' A new company opens an empty master-data form; with one company the single-company licence refuses.
     <Fact>
     Public Sub NuovaAziendaELicenza()
-        Chiudi()
         NuovaBase()
         Dim f = MyProject.Forms.frmInputAzienda
         f.Show()
@@ -101,7 +62,7 @@ Public Class Aziende
         g.cmdCambioAzienda.PerformClick()
         Attendi()
         Assert.Equal(0, Conta("AB_AZIENDE"))
-        NuovaAzienda("01234567897", "Alfa srl")
+        NuovaAzienda()
         f = MyProject.Forms.frmInputAzienda
         Assert.True(f.Visible)
         f.cmdCreaNuova.PerformClick()
@@ -116,9 +77,7 @@ Public Class Aziende
     ' Master data of a new company typed in and saved on closing; then changed to a legal person.
     <Fact>
     Public Sub DatiAnagrafici()
-        Chiudi()
         NuovaBase()
-        CodAnaAzienda = ""
         Dim g = MyProject.Forms.frmGestioneModello
         g.Show()
         g.txtCF.Text = "RSSMRA85T10A562S" : g.txtPARTITAIVA.Text = "01234567897" : g.txtCODATTIVITA.Text = "620100"
@@ -155,9 +114,7 @@ Public Class Aziende
     ' ControllaDati: check characters of tax code and VAT number (forcing offered), required fields.
     <Fact>
     Public Sub ControlloDati()
-        Chiudi()
         NuovaBase()
-        CodAnaAzienda = ""
         Dim g = MyProject.Forms.frmGestioneModello
         g.Show()
         g.txtCF.Text = "RSSMRA85T10A562T" : g.txtPARTITAIVA.Text = "01234567897" : g.txtCODATTIVITA.Text = "620100" : g.txtCOGNOME.Text = "Rossi"
@@ -184,21 +141,18 @@ Public Class Aziende
     ' The activity code picked in frmRicerca, after filtering on typed text.
     <Fact>
     Public Sub CodiceAttivita()
-        Chiudi()
         NuovaBase()
-        CodAnaAzienda = ""
         Dim g = MyProject.Forms.frmGestioneModello
         g.Show()
         Dim Righe As New List(Of Integer)
-        Durante(Of frmRicerca)(Sub(r)
-                                   Righe.Add(r.rptcListaCerca.RowCount)
-                                   r.txtFiltro.Text = "commerciali"
-                                   Righe.Add(r.rptcListaCerca.RowCount)
-                                   r.rptcListaCerca.Row = 1
-                                   r.cmdOk.PerformClick()
-                               End Sub)
+        Quando(Of frmRicerca)(Sub(r)
+                                  Righe.Add(r.rptcListaCerca.RowCount)
+                                  r.txtFiltro.Text = "commerciali"
+                                  Righe.Add(r.rptcListaCerca.RowCount)
+                                  r.rptcListaCerca.Row = 1
+                                  r.cmdOk.PerformClick()
+                              End Sub)
         g.cmdHelp3.PerformClick()
-        If Errore IsNot Nothing Then Throw Errore
         Assert.Equal({5, 2}, Righe)
         Assert.Equal("692012", g.txtCODATTIVITA.Text)
         Chiudi()
@@ -207,16 +161,14 @@ Public Class Aziende
     ' A company opened from the list (double-click, or the button) shows its data; closing goes back.
     <Fact>
     Public Sub ApriAzienda()
-        Chiudi()
         NuovaBase()
-        CodAnaAzienda = ""
         SalvaAB_AZIENDE("RSSMRA85T10A562S", "01234567897", "62.01.00", "r@x.it", "051", "052", True, "Rossi", "Mario", "F", "10/12/1985", "Bologna", "BO", "",
                         "VRDLGU70A01A944X", "01", "01/01/2017", "", "Verdi", "Luigi", "M", "01/01/1970", "Bologna", "BO", "", "00000010215", "00000", "Studio", False, "", False, False)
         NuovaAzienda("00000010215", "Beta spa")
         Dim f = MyProject.Forms.frmInputAzienda
         f.Show()
         Attendi()
-        DoppioClick(f.rptcLista, 1)
+        DoppioClic(f.rptcLista, 1)
         Attendi()
         Dim g = MyProject.Forms.frmGestioneModello
         Assert.True(f.IsDisposed)
@@ -241,9 +193,8 @@ Public Class Aziende
     ' Deleting a company takes its filings and section rows, and nothing of the other company.
     <Fact>
     Public Sub EliminaAzienda()
-        Chiudi()
         NuovaBase()
-        NuovaAzienda("01234567897", "Alfa srl")
+        NuovaAzienda()
         NuovaAzienda("00000010215", "Beta spa")
         Dim Tabelle = {"AB_FRONTESPIZIO", "FA", "SA", "BL", "FE", "NE", "DF", "FR", "NR", "FN", "TU", "SE"}
         For Each t In Tabelle
@@ -270,7 +221,6 @@ Public Class Aziende
     ' The programs registered in the settings: the offer at start, then the ticked companies imported.
     <Fact>
     Public Sub ImportaAziende()
-        Chiudi()
         NuovaBase()
         Dim Cartella = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Cartella)
@@ -292,16 +242,15 @@ Public Class Aziende
             Attendi()
             Assert.Equal("Vuoi importare le aziende di Abaco Enterprise?", Messaggi.Single())
             Dim Elenco = ""
-            Durante(Of frmImportAziendaAbaco)(Sub(d)
-                                                  Elenco = String.Join(";", d.rptcListaAziende.GetDataRows().Select(Function(r) String.Join(",", Enumerable.Range(1, 6).Select(Function(i) Trim(CStr(r.Cells(i).Value))))))
-                                                  Dim v = CType(d.rptcListaAziende.Controls(0), DataGridView)
-                                                  For i = 1 To 3
-                                                      v(0, i).Value = True
-                                                  Next
-                                                  d.cmdCreaNuova.PerformClick()
-                                              End Sub)
+            Quando(Of frmImportAziendaAbaco)(Sub(d)
+                                                 Elenco = String.Join(";", d.rptcListaAziende.GetDataRows().Select(Function(r) String.Join(",", Enumerable.Range(1, 6).Select(Function(i) Trim(CStr(r.Cells(i).Value))))))
+                                                 Dim v = CType(d.rptcListaAziende.Controls(0), DataGridView)
+                                                 For i = 1 To 3
+                                                     v(0, i).Value = True
+                                                 Next
+                                                 d.cmdCreaNuova.PerformClick()
+                                             End Sub)
             f.cmdImportaAbaco.PerformClick()
-            If Errore IsNot Nothing Then Throw Errore
             Assert.Equal("01234567897,Alfa srl,A01,X,,;RSSMRA85T10A562S," & "Rossi".PadRight(60) & "Mario,A02,X,,;01234567897,Gamma snc,7,,X,;00000010215,Delta studio,9,,,X", Elenco)
             Assert.Equal("7,9,A02", String.Join(",", f.rptcLista.GetDataRows().Select(Function(r) CStr(r.Cells(2).Value)).OrderBy(Function(c) c)))
             Assert.Equal("7|GAMMA SNC|0|1|0;9|DELTA STUDIO|0|0|1", Valore("SELECT group_concat(CodiceAna||'|'||RS||'|'||ABACO||'|'||GESTIONALE||'|'||PARCELLAZIONE, ';') FROM AB_AZIENDE WHERE NOT ABACO"))
@@ -317,7 +266,6 @@ Public Class Aziende
     ' Help commands hand their link to ApriLink; stand-in openers in PATH record what they get.
     <Fact>
     Public Sub Guida()
-        Chiudi()
         NuovaBase()
         Dim Cartella = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Cartella)
@@ -354,7 +302,7 @@ Public Class Aziende
     <Fact>
     Public Sub CodiciAzienda()
         NuovaBase()
-        NuovaAzienda("01234567897", "Alfa srl")
+        NuovaAzienda()
         SalvaAB_AZIENDE("01234567897", "01234567897", "", "", "", "", False, "", "", "", "", "", "", "Alfa spa", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
         Assert.Equal("0|Alfa spa", Valore("SELECT group_concat(CodiceAna||'|'||RS) FROM AB_AZIENDE"))
         Base.Execute("INSERT INTO AB_AZIENDE (CodiceAna) VALUES ('2')")

@@ -4,106 +4,16 @@ Imports Spesometro2017.My
 
 Public Class Modelli
     Implements IDisposable
-    Private WithEvents Guardia As Timer
-    Private ReadOnly Aperte As New Dictionary(Of Form, Integer)
-    Private Errore As Exception
-    Private ReadOnly Azioni As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
     Private Shared ReadOnly LogFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "Logspesometro2017.txt")
 
-    ' Forms left undisposed crash Mono's finalizer thread at unload (their status bar's control host).
+    ' Forms left undisposed crash Mono's finalizer thread at unload (their status bar's control host);
+    ' Chiudi also throws a failed dialog step.
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
-        If Guardia IsNot Nothing Then Guardia.Dispose()
-        If Errore IsNot Nothing Then Throw Errore
-    End Sub
-
-    ' A saved company, as frmInputAzienda leaves it when one is opened.
-    Private Sub Azienda(Optional ByVal Intermediario As String = "")
-        NuovaBase()
-        If Guardia Is Nothing Then Guardia = New Timer With {.Interval = 60, .Enabled = True}
-        SalvaAB_AZIENDE("01234567897", "01234567897", "620100", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", Intermediario, If(Intermediario = "", "", "00000"), "", False, "", False, False)
-    End Sub
-
-    ' Runs Fare on the next shown modal form of type T (a dialog the program opens).
-    Private Sub Quando(Of T As Form)(ByVal Fare As Action(Of T), Optional ByVal Quale As Func(Of Form, Boolean) = Nothing)
-        Azioni.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(If(Quale, Function(x) TypeOf x Is T AndAlso x.Modal), Sub(f) Fare(CType(f, T))))
-        Rispondi()
-    End Sub
-
-    Private Sub Guardia_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Guardia.Tick
-        ' Under Mono a message box over a disabled form drops the DialogResult that Rispondi sets; a box
-        ' still open on a later tick gets its first button clicked (Rispondi's default answer). A dialog
-        ' no test action waits for is closed after 3 s, as a failure, instead of hanging the run.
-        For Each b In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.Modal).ToList()
-            Dim n = 0
-            Aperte.TryGetValue(b, n)
-            Aperte(b) = n + 1
-            If b.GetType().Name = "MessageBoxForm" Then
-                If n > 2 Then b.Controls.OfType(Of Button).First().PerformClick()
-            ElseIf n > 50 AndAlso Not Azioni.Any(Function(z) z.Key(b)) Then
-                If Errore Is Nothing Then Errore = New Exception("Dialog left open: " & b.Name)
-                b.Close()
-            End If
-        Next
-        If Azioni.Count = 0 Then Return
-        Dim a = Azioni(0)
-        Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso a.Key(x))
-        If f Is Nothing Then Return
-        Azioni.RemoveAt(0)
-        f.BeginInvoke(New MethodInvoker(Sub()
-                                            Try
-                                                a.Value.Invoke(f)
-                                            Catch ex As Exception
-                                                ' a failed check must not leave the dialog waiting
-                                                If Errore Is Nothing Then Errore = ex
-                                                f.Close()
-                                            End Try
-                                        End Sub))
-    End Sub
-
-    ' Clicks the menu or toolbar item of a command, found by the command's caption.
-    Private Shared Sub Comando(ByVal f As Form, ByVal Chiave As String)
-        Dim m = CType(f.GetType().GetProperty("uiCommandManagerStandard", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Janus.Windows.UI.CommandBars.UICommandManager)
-        Dim Testo = m.Commands(Chiave).Text
-        Dim Voci = f.Controls.Find("UiCommandBarBottoni", True).Concat(f.Controls.Find("UiCommandBarMenu", True)).SelectMany(Function(b) CType(b, ToolStrip).Items.Cast(Of ToolStripItem)).ToList()
-        Dim i = 0
-        Do While i < Voci.Count
-            Dim d = TryCast(Voci(i), ToolStripDropDownItem)
-            If d IsNot Nothing Then Voci.AddRange(d.DropDownItems.Cast(Of ToolStripItem))
-            i += 1
-        Loop
-        Rispondi()
-        Dim Voce = Voci.First(Function(v) v.Text = Testo AndAlso TypeOf v IsNot ToolStripSeparator)
-        Assert.True(Voce.Enabled, Chiave)
-        Voce.PerformClick()
-        Attendi(100)
-    End Sub
-
-    ' frmGestioneModello's cmdSpesometro for an ordinary filing of a data type (A, D, BL, SE).
-    Private Shared Function Apri(ByVal Tipo As String) As frmModello
-        Dim g = MyProject.Forms.frmGestioneModello
-        g.Show()
-        Attendi()
-        Select Case Tipo
-            Case "A" : g.optDATIAGGREGATI.Checked = True
-            Case "D" : g.optDATIANALITICI.Checked = True
-            Case "BL" : g.optBL.Checked = True
-            Case "SE" : g.optSE.Checked = True
-        End Select
-        Rispondi()
-        g.cmdSpesometro.PerformClick()
-        Attendi()
-        Return MyProject.Forms.frmModello
-    End Function
-
-    ' A user's click on a section's tab.
-    Private Shared Sub Scheda(ByVal f As frmModello, ByVal Quadro As Integer)
-        f.tabModello.SelectedIndex = Quadro
-        GetType(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.tabModello, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Chiudi()
     End Sub
 
     ' Adds a row in a section: the tab, the insert command, the section's form filled and confirmed.
-    Private Sub Riga(Of T As Form)(ByVal f As frmModello, ByVal Quadro As Integer, ByVal Compila As Action(Of T))
+    Private Shared Sub Riga(Of T As Form)(ByVal f As frmModello, ByVal Quadro As Integer, ByVal Compila As Action(Of T))
         Scheda(f, Quadro)
         Quando(Of T)(Sub(d)
                          Compila(d)
@@ -111,16 +21,6 @@ Public Class Modelli
                          If Not d.IsDisposed Then Rispondi(DialogResult.No) : Premi(d, "cmdCancel")
                      End Sub)
         Comando(f, "cmdInserisci")
-    End Sub
-
-    Private Shared Sub Premi(ByVal d As Form, ByVal Nome As String)
-        CType(d.Controls.Find(Nome, True)(0), Button).PerformClick()
-    End Sub
-
-    ' A user's double-click on a grid row.
-    Private Shared Sub DoppioClic(ByVal g As Janus.Windows.GridEX.GridEX, ByVal Riga As Integer)
-        Dim v = g.Controls.OfType(Of DataGridView).First()
-        GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New DataGridViewCellEventArgs(0, Riga)})
     End Sub
 
     Private Shared Sub Fa(ByVal d As frmFA)
@@ -142,7 +42,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub CreaSalvaRiapre()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = Apri("A")
         Assert.True(f.Visible)
         Assert.Equal({"X", "2016", ""}, {f.lblTIPO_DATI_A.Text, f.lblANNO.Text, f.lblID.Text})
@@ -154,16 +55,14 @@ Public Class Modelli
                              End Sub)
         Assert.Equal({"1", "X", "1", "X"}, {f.lblFA001.Text, f.lblFA.Text, f.lblSA002.Text, f.lblSA.Text})
         If File.Exists(LogFile) Then File.Delete(LogFile)
-        Rispondi(DialogResult.Yes)
-        Comando(f, "cmdSalva")
+        Comando(f, "cmdSalva", DialogResult.Yes)
         Assert.Contains("Controllo formale terminato, nessuna anomalia riscontrata.", Messaggi)
         Assert.False(File.Exists(LogFile))
         Dim ID = CInt(Valore("SELECT ID FROM AB_FRONTESPIZIO WHERE TIPO_DATI='A' AND TIPOINVIO='0' AND FA=1 AND SA=1 AND FA001=1 AND SA002=1"))
         Assert.Equal(CStr(ID), f.lblID.Text)
         Assert.Equal("1000|220|2", CStr(Valore("SELECT ATTIVE_IMPONIBILE || '|' || ATTIVE_IMPOSTA || '|' || N_ATTIVE FROM FA WHERE ID=? AND PIVA='00000010215' AND PROGRESSIVO=1", ID)))
         Assert.Equal(5000, CInt(Valore("SELECT IMPORTO FROM SA WHERE ID=? AND CF='RSSMRA80A01H501U'", ID)))
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdCambiaModello")
+        Comando(f, "cmdCambiaModello", DialogResult.No)
         Attendi()
         Assert.True(MyProject.Forms.frmGestioneModello.Visible)
         f = Apri("A")
@@ -174,7 +73,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub RighiDeiQuadriAnalitici()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = Apri("D")
         Assert.Equal("X", f.lblTIPO_DATI_D.Text)
         Riga(Of frmFE)(f, 4, Sub(d)
@@ -228,8 +128,7 @@ Public Class Modelli
         Scheda(f, 5)
         Comando(f, "cmdElimina")
         Assert.Equal({"0", ""}, {f.lblNE006.Text, f.lblNE.Text})
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdSalva")
+        Comando(f, "cmdSalva", DialogResult.No)
         Dim ID = f.lblID.Text
         Assert.Equal({1, 0, 1, 1, 1, 1, 1, 1}, {"FE", "NE", "DF", "FR", "NR", "FN", "TU", "SE"}.Select(Function(q) CInt(Valore("SELECT COUNT(*) FROM " & q & " WHERE ID=?", ID))))
         Assert.Equal("200|44", CStr(Valore("SELECT IMPORTO || '|' || IMPOSTA FROM FE WHERE ID=?", ID)))
@@ -239,22 +138,22 @@ Public Class Modelli
 
     <Fact>
     Public Sub SvuotaQuadro()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = Apri("A")
         Riga(Of frmFA)(f, 1, AddressOf Fa)
         Riga(Of frmFA)(f, 1, AddressOf Fa)
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdEliminaQuadro")
+        Comando(f, "cmdEliminaQuadro", DialogResult.No)
         Assert.Equal(2, f.rptcFA.RowCount)
-        Rispondi(DialogResult.Yes)
-        Comando(f, "cmdEliminaQuadro")
+        Comando(f, "cmdEliminaQuadro", DialogResult.Yes)
         Assert.Equal({0, 2}, {f.rptcFA.RowCount, Messaggi.Where(Function(m) m.Contains("quadro FA")).Count()})
         Assert.Equal({"0", ""}, {f.lblFA001.Text, f.lblFA.Text})
     End Sub
 
     <Fact>
     Public Sub SalvaConIntermediarioEControlloFormale()
-        Azienda("RSSMRA80A01H501U")
+        NuovaBase()
+        NuovaAzienda(Intermediario:="RSSMRA80A01H501U", NumeroCaf:="00000")
         If File.Exists(LogFile) Then File.Delete(LogFile)
         Dim f = Apri("A")
         Riga(Of frmFA)(f, 1, Sub(d)
@@ -266,8 +165,7 @@ Public Class Modelli
         Assert.Contains("Data dell'impegno a trasmettere obbligatoria in presenza di intermediario.", Messaggi)
         Assert.Equal(0, CInt(Valore("SELECT COUNT(*) FROM AB_FRONTESPIZIO")))
         f.txtDATAIMPEGNO.Text = "01/02/2017"
-        Rispondi(DialogResult.Yes, DialogResult.Yes)
-        Comando(f, "cmdCambiaModello")
+        Comando(f, "cmdCambiaModello", DialogResult.Yes, DialogResult.Yes)
         Attendi()
         Assert.Equal("01/02/2017", CStr(Valore("SELECT DATAIMPEGNO FROM AB_FRONTESPIZIO WHERE FA001=1")))
         Assert.Contains("Riscontrate anomalie nei quadri. Verrà visualizzato un elenco delle anomalie", Messaggi)
@@ -278,7 +176,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub SegnalazioniDelControlloFormale()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = ModelloSalvato("D",
             "INSERT INTO FE (ID, PARTITA_IVA, CODICE_FISCALE, N_DOC, DATA_REG, IMPORTO, IMPOSTA) VALUES ('00000010215', 'RSSMRA80A01H501U', '1', '', 100, 22)",
             "INSERT INTO FE (ID, PARTITA_IVA, N_DOC, DATA_REG, IMPORTO, IMPOSTA) VALUES ('80000000002', '2', '03/05/2015', 1005, 222)",
@@ -306,15 +205,14 @@ Public Class Modelli
 
     <Fact>
     Public Sub EliminaModello()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = ModelloSalvato("A", "INSERT INTO FA (ID, PIVA, N_ATTIVE, ATTIVE_IMPONIBILE) VALUES ('00000010215', 1, 100)",
                                "INSERT INTO SA (ID, CF, IMPORTO) VALUES ('RSSMRA80A01H501U', 4000)")
         Assert.Equal(1, f.rptcFA.RowCount)
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdEliminaModello")
+        Comando(f, "cmdEliminaModello", DialogResult.No)
         Assert.Equal(1, CInt(Valore("SELECT COUNT(*) FROM AB_FRONTESPIZIO")))
-        Rispondi(DialogResult.Yes)
-        Comando(f, "cmdEliminaModello")
+        Comando(f, "cmdEliminaModello", DialogResult.Yes)
         Attendi()
         Assert.Equal({0, 0, 0}, {"AB_FRONTESPIZIO", "FA", "SA"}.Select(Function(t) CInt(Valore("SELECT COUNT(*) FROM " & t))))
         Assert.True(f.IsDisposed)
@@ -330,7 +228,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub SanMarinoDaSceltaERicerca()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Quando(Of frmSceltaModello)(Sub(d)
                                         Assert.True(d.optModello1.Checked)
                                         d.OK_Button.PerformClick()
@@ -339,8 +238,7 @@ Public Class Modelli
         Assert.Equal({"X", "2017", "True"}, {f.lblSE.Text, f.lblANNO.Text, CStr(f.udMese.Enabled)})
         Riga(Of frmSE)(f, 11, AddressOf Se)
         f.udMese.Text = "05"
-        Rispondi(DialogResult.No, DialogResult.No)
-        Comando(f, "cmdSalva")
+        Comando(f, "cmdSalva", DialogResult.No, DialogResult.No)
         Assert.Equal("05", CStr(Valore("SELECT MESE FROM AB_FRONTESPIZIO WHERE TIPO_DATI='SE' AND SE010=1")))
         Comando(f, "cmdCambiaModello")
         ' a new one proposes the next month
@@ -350,8 +248,7 @@ Public Class Modelli
                                     End Sub)
         f = Apri("SE")
         Assert.Equal({"06", "", "0"}, {f.udMese.Text, f.lblID.Text, CStr(f.rptcSE.RowCount)})
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdCambiaModello")
+        Comando(f, "cmdCambiaModello", DialogResult.No)
         ' the saved one, picked in frmRicerca
         Quando(Of frmSceltaModello)(Sub(d)
                                         Assert.True(d.optModello2.Checked)
@@ -367,7 +264,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub ControparteDaAnagraficaEGriglie()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Base.Execute("INSERT INTO _ANA_CLI_FOR (COGNOME, NOME) VALUES ('Rossi', 'Mario')")
         Base.Execute("INSERT INTO _ANA_CLI_FOR (DENOMINAZIONE, CITTA_SEDE_LEGALE, INDIRIZZO_SEDE_LEGALE, STATO_ESTERO_SEDE_LEGALE) VALUES ('Omega Ltd', 'Tirana', 'Rruga 5', '001')")
         Dim f = Apri("BL")
@@ -398,7 +296,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub SostitutivaEAnnullamento()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         ModelloSalvato("A", "INSERT INTO FA (ID, PIVA, N_ATTIVE, ATTIVE_IMPONIBILE) VALUES ('00000010215', 1, 100)").Dispose()
         Dim g = MyProject.Forms.frmGestioneModello
         g.Show()
@@ -417,8 +316,7 @@ Public Class Modelli
         Attendi()
         Dim f = MyProject.Forms.frmModello
         Assert.Equal({"X", "17010112345678901", "42", "", "1"}, {f.lblTIPOINVIO_1.Text, f.lblPROTOCOLLO_SOST_ANN.Text, f.lblPROTOCOLLO.Text, f.lblID.Text, CStr(f.rptcFA.RowCount)})
-        Rispondi(DialogResult.No, DialogResult.No)
-        Comando(f, "cmdSalva")
+        Comando(f, "cmdSalva", DialogResult.No, DialogResult.No)
         Comando(f, "cmdCambiaModello")
         Attendi()
         Assert.Equal(1, CInt(Valore("SELECT COUNT(*) FROM FA WHERE ID=(SELECT ID FROM AB_FRONTESPIZIO WHERE TIPOINVIO='1' AND PROTOCOLLO_SOST_ANN='17010112345678901' AND PROTOCOLLO='42')")))
@@ -438,7 +336,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub TotaliDeiQuadri()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = ModelloSalvato("D",
             "INSERT INTO FE (ID, DOC_RIEPILOGATIVO, IMPORTO) VALUES ('X', 100)",
             "INSERT INTO FE (ID, DOC_RIEPILOGATIVO, IMPORTO) VALUES ('', 100)",
@@ -453,14 +352,14 @@ Public Class Modelli
         Scheda(f, 8)
         Comando(f, "cmdElimina")
         Assert.Equal({"1", "1", "0", ""}, {f.lblFR005_1.Text, f.lblFR005_2.Text, f.lblNR007.Text, f.lblNR.Text})
-        Rispondi(DialogResult.No)
-        Comando(f, "cmdSalva")
+        Comando(f, "cmdSalva", DialogResult.No)
         Assert.Equal("1 1 1 1 1 1 0 1 X", CStr(Valore("SELECT FE004_1 || ' ' || FE004_2 || ' ' || FR005_1 || ' ' || FR005_2 || ' ' || FE || ' ' || FR || ' ' || NR || ' ' || DF008 || ' ' || (SELECT CONFERMA_IMPORTO FROM DF) FROM AB_FRONTESPIZIO")))
     End Sub
 
     <Fact>
     Public Sub ColonneTipizzateSenzaRighi()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = Apri("BL")
         Dim t = CType(GetType(frmModello).GetField("dsBL", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), DataSet).Tables("BL")
         Assert.Equal(0, t.Rows.Count)
@@ -474,7 +373,8 @@ Public Class Modelli
 
     <Fact>
     Public Sub TabelleDiRiferimento()
-        Azienda()
+        NuovaBase()
+        NuovaAzienda()
         Dim f = Apri("A")
         Comando(f, "PROVINCE")
         Dim t = Application.OpenForms.OfType(Of frmTabelle).Single()
@@ -488,8 +388,7 @@ Public Class Modelli
         Comando(t, "cmdSalva")
         Assert.Equal("GENOVA CITTA", CStr(Valore("SELECT DESCRIZIONE FROM _PROVINCE WHERE CODICE='GE'")))
         t.txtDato0.Text = "GE"
-        Rispondi(DialogResult.Yes)
-        Comando(t, "cmdElimina")
+        Comando(t, "cmdElimina", DialogResult.Yes)
         Assert.Equal({"0", "7"}, {CStr(Valore("SELECT COUNT(*) FROM _PROVINCE WHERE CODICE='GE'")), CStr(t.rptcListaTabella.RowCount)})
         Comando(t, "cmdStampa")
         Attendi()
@@ -516,7 +415,8 @@ Public Class Modelli
     Public Sub InformazioniEPriorita()
         Dim Indietro = {Ripristina("Spesometro2017", "Priorità"), Ripristina("Costanti", "PathLiveUpdate"), Ripristina("InfoProgramma", "NomeProgramma"), Ripristina("InfoProgramma", "RelProgramma")}
         Try
-            Azienda()
+            NuovaBase()
+            NuovaAzienda()
             SaveSetting("MondoAbacoLiveUpdate", "Spesometro2017", "Priorità", "7")
             Dim f = Apri("A")
             Comando(f, "Informazioni Su...")
@@ -548,7 +448,8 @@ Public Class Modelli
     Public Sub ControlloAggiornamenti()
         Dim Indietro = {Ripristina("Spesometro2017", "Priorità"), Ripristina("Costanti", "PathLiveUpdate"), Ripristina("InfoProgramma", "NomeProgramma"), Ripristina("InfoProgramma", "RelProgramma")}
         Try
-            Azienda()
+            NuovaBase()
+            NuovaAzienda()
             SaveSetting("MondoAbacoLiveUpdate", "Spesometro2017", "Priorità", "5")
             Base.Execute("INSERT INTO _COSTANTI (CODICE, DESCRIZIONE) VALUES ('AGGIORNAMENTO', '01/01/2017')")
             ' automatic: once a day

@@ -1,7 +1,5 @@
 ' Printing: the filing's model and the commitment to transmit, as PDFs on the Desktop; missing templates.
-Imports System.Reflection
 Imports System.Text.RegularExpressions
-Imports Spesometro2017.My
 
 Public Class Stampa
     Private Shared ReadOnly Scrivania As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
@@ -18,45 +16,29 @@ Public Class Stampa
         Rs.Close()
     End Sub
 
-    Private Shared Sub Chiudi()
-        For Each f In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
-    End Sub
-
     ' A company with an intermediary and an aggregated filing with an FA and an SA row, opened from
     ' frmGestioneModello; the templates beside the database as start.sh puts them.
     Private Shared Function Modello() As frmModello
-        Chiudi()
         NuovaBase()
         Dim Pagine = Path.Combine(Path.GetDirectoryName(CartellaDtb), "Modelli", "Pagine")
         Directory.CreateDirectory(Pagine)
         For Each p In Directory.GetFiles(Path.Combine(Radice, "001_DllModello2017/Modelli/Pagine"), "*.pdf")
             File.Copy(p, Path.Combine(Pagine, Path.GetFileName(p)), True)
         Next
-        SalvaAB_AZIENDE("01234567897", "01234567897", "620100", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "RSSMRA80A01H501U", "00000", "Studio Rossi", False, "", False, False)
+        NuovaAzienda(Intermediario:="RSSMRA80A01H501U", NumeroCaf:="00000", NomeIntermediario:="Studio Rossi")
         Riga("AB_FRONTESPIZIO", "CodiceAna", CodAnaAzienda, "ANNO", "2016", "TIPOINVIO", "0", "TIPO_DATI", "A", "DATAIMPEGNO", "15/02/2017", "TIPO_IMPEGNO", "1")
         Dim ID = Valore("SELECT MAX(ID) FROM AB_FRONTESPIZIO")
         Riga("FA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "PIVA", "00000010215", "N_ATTIVE", 2, "ATTIVE_IMPONIBILE", 1234, "ATTIVE_IMPOSTA", 271)
         Riga("SA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "CF", "VRDLGU70A01A944X", "N_OPERAZIONI", 1, "IMPORTO", 5678)
-        Dim g = MyProject.Forms.frmGestioneModello
-        g.Show()
-        Attendi()
-        g.optDATIAGGREGATI.Checked = True
-        Rispondi()
-        g.cmdSpesometro.PerformClick()
-        Attendi()
-        Return MyProject.Forms.frmModello
+        Return Apri("A")
     End Function
 
-    ' Clicks the command's item in the button bar's "Stampe" menu, answering No to the formal check
-    ' the save asks for; returns the text of each page of the PDF left on the Desktop as Nome.
+    ' Clicks the command's item, answering No to the formal check the save asks for; returns the text of each page of the PDF left on the Desktop as Nome.
     Private Shared Function Stampa(ByVal f As frmModello, ByVal Chiave As String, ByVal Nome As String) As String()
         Dim Pdf = Path.Combine(Scrivania, Nome)
         File.Delete(Pdf)
-        Dim m = CType(f.GetType().GetProperty("uiCommandManagerStandard", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Janus.Windows.UI.CommandBars.UICommandManager)
-        Dim Voci = f.UiCommandBarBottoni.Items.OfType(Of ToolStripDropDownItem).SelectMany(Function(v) v.DropDownItems.Cast(Of ToolStripItem))
         Messaggi.Clear()
-        Rispondi(DialogResult.No)
-        Voci.First(Function(v) v.Text = m.Commands(Chiave).Text).PerformClick()
+        Comando(f, Chiave, DialogResult.No)
         Attendi()
         Assert.True(f.Enabled)
         Try

@@ -6,67 +6,24 @@ Public Class Trasferimenti
         End Get
     End Property
 
-    ' Steps run by a timer on the first open form they fit (modal forms and file dialogs included).
-    Private Shared ReadOnly Passi As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
-    Private Shared WithEvents Pilota As Timer
-
-    Private Shared Sub Quando(ByVal Adatto As Func(Of Form, Boolean), ByVal Azione As Action(Of Form))
-        Passi.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Adatto, Azione))
-        If Pilota Is Nothing Then Pilota = New Timer With {.Interval = 60, .Enabled = True}
-        Rispondi()
-    End Sub
-
-    Private Shared Sub Pilota_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Pilota.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Passi.Count > 0 AndAlso f.Visible AndAlso Passi.Peek().Key(f) Then
-                Dim a = Passi.Dequeue().Value
-                f.BeginInvoke(Sub() a(f))
-                Return
-            End If
-        Next
-    End Sub
-
     ' A user types the path in the open/save dialog's file name box and presses its button.
     Private Shared Sub ScegliFile(ByVal File As String)
-        Quando(Function(f) f.GetType().Name = "DialogForm",
-               Sub(f)
-                   Dim Tutti As Func(Of Control, IEnumerable(Of Control)) = Nothing
-                   Tutti = Function(c) c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Tutti(x)))
-                   Tutti(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = File
-                   CType(f.AcceptButton, Button).PerformClick()
-               End Sub)
+        Quando(Of Form)(Sub(f)
+                            Dim Tutti As Func(Of Control, IEnumerable(Of Control)) = Nothing
+                            Tutti = Function(c) c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Tutti(x)))
+                            Tutti(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = File
+                            CType(f.AcceptButton, Button).PerformClick()
+                        End Sub, Function(f) f.GetType().Name = "DialogForm")
     End Sub
 
     ' A company saved as frmGestioneModello saves it, then a new filing of the given data type opened from it.
     ' Sql (with @p0 for the company code) adds stored data first.
     Private Shared Function ApriModello(ByVal TipoDati As String, Optional ByVal Sql As String = "") As frmModello
         NuovaBase()
-        SalvaAB_AZIENDE("01234567897", "01234567897", "62.01.00", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
+        NuovaAzienda()
         If Sql <> "" Then Esegui(Sql, CodAnaAzienda)
-        Dim g = Moduli.frmGestioneModello
-        g.Show()
-        Attendi()
-        If TipoDati = "D" Then g.optDATIANALITICI.Checked = True
-        Rispondi()
-        g.cmdSpesometro.PerformClick()
-        Attendi()
-        Return Moduli.frmModello
+        Return Apri(TipoDati)
     End Function
-
-    ' Clicks the menu or bar item of a frmModello command.
-    Private Shared Sub Comando(ByVal f As frmModello, ByVal Key As String, ByVal ParamArray Risposte() As DialogResult)
-        Dim Testo = f.uiCommandManagerStandard.Commands(Key).Text
-        Dim Voci As Func(Of ToolStripItemCollection, IEnumerable(Of ToolStripItem)) = Nothing
-        Voci = Function(c) c.Cast(Of ToolStripItem).SelectMany(Function(i) {i}.Concat(If(TypeOf i Is ToolStripDropDownItem, Voci(CType(i, ToolStripDropDownItem).DropDownItems), {})))
-        Rispondi(Risposte)
-        Voci(f.UiCommandBarMenu.Items).Concat(Voci(f.UiCommandBarBottoni.Items)).First(Function(i) i.Text = Testo).PerformClick()
-    End Sub
-
-    ' Closes what a test left open without the closing prompts.
-    Private Shared Sub Chiudi()
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList() : f.Dispose() : Next
-        Passi.Clear()
-    End Sub
 
     ' A wrong column count is refused; a right file becomes FE rows with the section's totals.
     <Fact>
@@ -75,14 +32,13 @@ Public Class Trasferimenti
         Dim Csv = Path.Combine(Path.GetTempPath(), "fe.csv")
         For Each Righe In {"1;2;3;4;5;6;7;8;9;10", "01234567897;;;;;;01/02/2017;03/02/2017;12;1000;220"}
             File.WriteAllLines(Csv, {"intestazione;" & Righe.Substring(Righe.IndexOf(";") + 1), Righe})
-            Quando(Function(f) TypeOf f Is frmImportaCSV, Sub(f)
-                                                            Dim c = CType(f, frmImportaCSV)
-                                                            c.optModelloFE.Checked = True
-                                                            ScegliFile(Csv)
-                                                            Rispondi(DialogResult.No)
-                                                            c.cmdImporta.PerformClick()
-                                                            c.Close()
-                                                        End Sub)
+            Quando(Of frmImportaCSV)(Sub(c)
+                                         c.optModelloFE.Checked = True
+                                         ScegliFile(Csv)
+                                         Rispondi(DialogResult.No)
+                                         c.cmdImporta.PerformClick()
+                                         c.Close()
+                                     End Sub)
             Comando(m, "Importa Elenchi da File CSV")
         Next
         Assert.StartsWith("Nel file sono presenti 10 colonne invece che le 11", Messaggi(0))
@@ -104,9 +60,8 @@ Public Class Trasferimenti
             Dim Cartella = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
             Directory.CreateDirectory(Cartella)
             Dim Attesi As New Dictionary(Of String, Integer)
-            Quando(Function(f) TypeOf f Is frmImportaCSV,
-                   Sub(f)
-                       Dim c = CType(f, frmImportaCSV)
+            Quando(Of frmImportaCSV)(
+                   Sub(c)
                        Assert.False(c.cmdImporta.Visible)
                        For Each o In {c.optModelloFA, c.optModelloSA, c.optModelloBL, c.optModelloFE, c.optModelloNE, c.optModelloDF, c.optModelloFR, c.optModelloNR, c.optModelloFN, c.optModelloTU, c.optModelloSE}
                            o.Checked = True
@@ -136,8 +91,7 @@ Public Class Trasferimenti
         Dim m = ApriModello("D", "INSERT INTO AB_FRONTESPIZIO (ID, CodiceAna, TIPOINVIO, TIPO_DATI) VALUES (7, @p0, '0', 'D'); " &
                             "INSERT INTO FE (ID, CodiceAna, PROGRESSIVO, PARTITA_IVA, N_DOC, IMPORTO, IMPOSTA) VALUES (7, @p0, 1, '01234567897', 'F12', 1000, 220), (7, @p0, 2, '00000010215', 'F13', 500, 110)")
         Assert.Equal(2, m.rptcFE.RowCount)
-        m.tabModello.SelectedIndex = 4
-        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m.tabModello, {New MouseEventArgs(MouseButtons.Left, 1, 10, 5, 0)})
+        Scheda(m, 4)
         Comando(m, "cmdStampaLista")
         Attendi()
         Dim Doc = CType(Application.OpenForms.OfType(Of frmPrintPreview).Single().Controls.OfType(Of PrintPreviewControl).Single().Document, Janus.Windows.GridEX.GridEXPrintDocument)
@@ -192,12 +146,12 @@ Public Class Trasferimenti
             a.Show()
             Attendi()
             For Each Giro In New String()() {New String() {Errato, Buono}, New String() {Aggregato}}
-                Quando(Function(f) TypeOf f Is frmImportaFile,
+                Quando(Of frmImportaFile)(
                        Sub(f)
                            For Each Nome In Giro
                                ScegliFile(Nome)
                                Rispondi(DialogResult.Yes, DialogResult.OK)
-                               CType(f, frmImportaFile).cmdImporta.PerformClick()
+                               f.cmdImporta.PerformClick()
                            Next
                        End Sub)
                 a.txtImportCEE.PerformClick()
@@ -231,16 +185,9 @@ Public Class Trasferimenti
     ' A company linked to another program (its code there is 1) opens a new filing of type A or D, as after frmInputAzienda.
     Private Shared Function ApriCollegata(ByVal TipoDati As String, ByVal Abaco As Boolean, ByVal Gestionale As Boolean, ByVal Parcellazione As Boolean, ByVal ParamArray Risposte() As DialogResult) As frmModello
         NuovaBase()
-        SalvaAB_AZIENDE("01234567897", "01234567897", "620100", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "", "", "", Abaco, "1", Gestionale, Parcellazione)
+        NuovaAzienda(Abaco:=Abaco, Gestionale:=Gestionale, Parcellazione:=Parcellazione)
         AziendaAbaco = Abaco : AziendaGestionale = Gestionale : AziendaParcellazione = Parcellazione
-        Dim g = Moduli.frmGestioneModello
-        g.Show()
-        Attendi()
-        g.optDATIANALITICI.Checked = TipoDati = "D"
-        Rispondi(Risposte)
-        g.cmdSpesometro.PerformClick()
-        Attendi()
-        Return Moduli.frmModello
+        Return Apri(TipoDati, Risposte)
     End Function
 
     ' The imports' anomaly log, on the user's desktop.
@@ -350,10 +297,9 @@ Public Class Trasferimenti
     ' Two companies, one with an intermediary, and their filings (one of them sent), listed from frmInputAzienda's cmdTelematico.
     Private Shared Function ApriInvio() As frmInvioTelematico
         NuovaBase()
-        SalvaAB_AZIENDE("01234567897", "01234567897", "620100", "", "", "", False, "", "", "", "", "", "", "Alfa srl", "", "", "", "", "", "", "", "", "", "", "", "RSSMRA80A01H501U", "", "Studio Rossi", False, "", False, False)
+        NuovaAzienda(Intermediario:="RSSMRA80A01H501U", NomeIntermediario:="Studio Rossi")
         Dim A1 = CodAnaAzienda
-        CodAnaAzienda = ""
-        SalvaAB_AZIENDE("00000010215", "00000010215", "620100", "", "", "", False, "", "", "", "", "", "", "Beta spa", "", "", "", "", "", "", "", "", "", "", "", "", "", "", False, "", False, False)
+        NuovaAzienda("00000010215", "Beta spa")
         Esegui("INSERT INTO AB_FRONTESPIZIO (CodiceAna, TIPOINVIO, TIPO_DATI, INVIATO) VALUES (@p0,'0','D',0), (@p0,'0','A',1), (@p1,'0','BL',0)", A1, CodAnaAzienda)
         Dim a = Moduli.frmInputAzienda
         a.Show()
