@@ -71,6 +71,20 @@ Public Module Ambiente
         End Using
     End Sub
 
+    ' Registry settings "App|Section|Key[|Value]": sets those with a value; gives back what puts all of them back.
+    Public Function Imposta(ByVal ParamArray Voci() As String) As Action
+        Dim Vecchi = Voci.Select(Function(v) v.Split("|"c)).Select(Function(v) {v(0), v(1), v(2), GetSetting(v(0), v(1), v(2))}).ToList()
+        For Each v In Voci.Select(Function(x) x.Split("|"c)).Where(Function(x) x.Length = 4) : SaveSetting(v(0), v(1), v(2), v(3)) : Next
+        Return Sub()
+                   For Each v In Vecchi
+                       If v(3) <> "" Then SaveSetting(v(0), v(1), v(2), v(3)) Else If GetSetting(v(0), v(1), v(2)) <> "" Then DeleteSetting(v(0), v(1), v(2))
+                   Next
+               End Sub
+    End Function
+
+    ' What the update check writes (opening frmInputAzienda, frmAbout, the update command), and its priority.
+    Public ReadOnly Aggiornamento As String() = {"MondoAbacoLiveUpdate|Spesometro2017|Priorità", "MondoAbacoLiveUpdate|Costanti|PathLiveUpdate", "MondoAbacoLiveUpdate|InfoProgramma|NomeProgramma", "MondoAbacoLiveUpdate|InfoProgramma|RelProgramma"}
+
     ' One value of the first row a query gives on Base, with the values as ? parameters.
     Public Function Valore(ByVal Sql As String, ByVal ParamArray Valori() As Object) As Object
         Dim Cmd As New ADODB.Command With {.ActiveConnection = Base, .CommandText = Sql}

@@ -27,8 +27,7 @@ Public Class Aziende
         Dim Db2016 = CreaDatabase(File.ReadAllText(Path.Combine(Radice, "003_Spesometro2017/src/Dati2017.sql")) &
             "INSERT INTO AB_AZIENDE (CodiceAna, CF, RS, Persona, ABACO) VALUES ('5', '01234567897', 'Alfa srl', 0, 1);" &
             "INSERT INTO _ANA_CLI_FOR (COGNOME, DENOMINAZIONE) VALUES ('Bianchi', ''), ('', 'Gamma spa');")
-        SaveSetting("Spesometro2016", "Costanti", "Connessione", Db2016)
-        SaveSetting("Spesometro2017", "Costanti", "Conversione2016", "No")
+        Dim Ripristina = Imposta("Spesometro2016|Costanti|Connessione|" & Db2016, "Spesometro2017|Costanti|Conversione2016|No")
         Try
             NuovaBase()
             Dim v = GetType(frmInputAzienda).Assembly.GetName().Version
@@ -41,7 +40,7 @@ Public Class Aziende
             NuovaBase()
             Assert.Equal(0, Conta("AB_AZIENDE"))
         Finally
-            DeleteSetting("Spesometro2016")
+            Ripristina()
         End Try
     End Sub
 
@@ -231,10 +230,8 @@ Public Class Aziende
         Dim Mondo = "CREATE TABLE Aziende (CodiceAna INTEGER, CodiceFiscale TEXT, RagioneSociale TEXT, PartitaIVA TEXT, Email TEXT, Telefono1 TEXT, Fax TEXT);"
         CreaDatabase(Mondo & "INSERT INTO Aziende VALUES (7, '01234567897', 'Gamma snc', '01234567897', 'g@x.it', '', '');", Path.Combine(Cartella, "DatiNET.mdb"))
         CreaDatabase(Mondo & "INSERT INTO Aziende VALUES (9, '00000010215', 'Delta studio', '00000010215', '', '', '');", Path.Combine(Cartella, "DatiParcNET.mdb"))
-        SaveSetting("AbaAziendale", "Costanti", "CartellaProgramma", Cartella)
-        SaveSetting("AbaAziendale", "Costanti", "PathDBAccess", Abaco)
-        SaveSetting("Fatturazione", "Costanti", "Connessione", Cartella)
-        SaveSetting("Parcellazione", "Costanti", "Connessione", Cartella)
+        Dim Ripristina = Imposta("AbaAziendale|Costanti|CartellaProgramma|" & Cartella, "AbaAziendale|Costanti|PathDBAccess|" & Abaco,
+                                 "Fatturazione|Costanti|Connessione|" & Cartella, "Parcellazione|Costanti|Connessione|" & Cartella)
         Try
             Rispondi(DialogResult.No)
             Dim f = MyProject.Forms.frmInputAzienda
@@ -256,9 +253,7 @@ Public Class Aziende
             Assert.Equal("7|GAMMA SNC|0|1|0;9|DELTA STUDIO|0|0|1", Valore("SELECT group_concat(CodiceAna||'|'||RS||'|'||ABACO||'|'||GESTIONALE||'|'||PARCELLAZIONE, ';') FROM AB_AZIENDE WHERE NOT ABACO"))
             Assert.Equal("ROSSI|MARIO|1|1|00000010215|r@x.it", Valore("SELECT trim(COGNOME)||'|'||NOME||'|'||Persona||'|'||ABACO||'|'||PARTITAIVA||'|'||EMAIL FROM AB_AZIENDE WHERE CodiceAna='A02'"))
         Finally
-            For Each s In {"AbaAziendale", "Fatturazione", "Parcellazione"}
-                DeleteSetting(s)
-            Next
+            Ripristina()
             Chiudi()
         End Try
     End Sub

@@ -399,21 +399,9 @@ Public Class Modelli
         Assert.Equal(5, Application.OpenForms.OfType(Of frmTabelle).Single().rptcListaTabella.RowCount)
     End Sub
 
-    ' A setting of the program's registry section, given back as it was after the test.
-    Private Shared Function Ripristina(ByVal Sezione As String, ByVal Chiave As String) As Action
-        Dim v = GetSetting("MondoAbacoLiveUpdate", Sezione, Chiave, "§")
-        Return Sub()
-                   If v = "§" Then
-                       If GetSetting("MondoAbacoLiveUpdate", Sezione, Chiave, "§") <> "§" Then DeleteSetting("MondoAbacoLiveUpdate", Sezione, Chiave)
-                   Else
-                       SaveSetting("MondoAbacoLiveUpdate", Sezione, Chiave, v)
-                   End If
-               End Sub
-    End Function
-
     <Fact>
     Public Sub InformazioniEPriorita()
-        Dim Indietro = {Ripristina("Spesometro2017", "Priorità"), Ripristina("Costanti", "PathLiveUpdate"), Ripristina("InfoProgramma", "NomeProgramma"), Ripristina("InfoProgramma", "RelProgramma")}
+        Dim Ripristina = Imposta(Aggiornamento)
         Try
             NuovaBase()
             NuovaAzienda()
@@ -440,13 +428,13 @@ Public Class Modelli
             ControlloAggiornamentoSito(True)
             Assert.Equal("Spesometro2017", GetSetting("MondoAbacoLiveUpdate", "InfoProgramma", "NomeProgramma"))
         Finally
-            For Each r In Indietro : r() : Next
+            Ripristina()
         End Try
     End Sub
 
     <Fact>
     Public Sub ControlloAggiornamenti()
-        Dim Indietro = {Ripristina("Spesometro2017", "Priorità"), Ripristina("Costanti", "PathLiveUpdate"), Ripristina("InfoProgramma", "NomeProgramma"), Ripristina("InfoProgramma", "RelProgramma")}
+        Dim Ripristina = Imposta(Aggiornamento)
         Try
             NuovaBase()
             NuovaAzienda()
@@ -464,7 +452,7 @@ Public Class Modelli
             Dim v = My.Application.Info.Version
             Assert.Equal(v.Major & Format(v.Minor, "000") & Format(v.Revision, "000"), GetSetting("MondoAbacoLiveUpdate", "InfoProgramma", "RelProgramma"))
         Finally
-            For Each r In Indietro : r() : Next
+            Ripristina()
         End Try
     End Sub
 End Class

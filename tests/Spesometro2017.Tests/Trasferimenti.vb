@@ -168,20 +168,6 @@ Public Class Trasferimenti
         End Try
     End Sub
 
-    ' Registry settings "App|Section|Key[|Value]": sets those with a value; gives back what puts all of them back.
-    Private Shared Function Imposta(ByVal ParamArray Voci() As String) As Action
-        Dim Vecchi = Voci.Select(Function(v) v.Split("|"c)).Select(Function(v) {v(0), v(1), v(2), GetSetting(v(0), v(1), v(2))}).ToList()
-        For Each v In Voci.Select(Function(x) x.Split("|"c)).Where(Function(x) x.Length = 4) : SaveSetting(v(0), v(1), v(2), v(3)) : Next
-        Return Sub()
-                   For Each v In Vecchi
-                       If v(3) <> "" Then SaveSetting(v(0), v(1), v(2), v(3)) Else If GetSetting(v(0), v(1), v(2)) <> "" Then DeleteSetting(v(0), v(1), v(2))
-                   Next
-               End Sub
-    End Function
-
-    ' What opening frmInputAzienda writes (the update check).
-    Private Shared ReadOnly Aggiornamento As String() = {"MondoAbacoLiveUpdate|Costanti|PathLiveUpdate", "MondoAbacoLiveUpdate|InfoProgramma|NomeProgramma", "MondoAbacoLiveUpdate|InfoProgramma|RelProgramma"}
-
     ' A company linked to another program (its code there is 1) opens a new filing of type A or D, as after frmInputAzienda.
     Private Shared Function ApriCollegata(ByVal TipoDati As String, ByVal Abaco As Boolean, ByVal Gestionale As Boolean, ByVal Parcellazione As Boolean, ByVal ParamArray Risposte() As DialogResult) As frmModello
         NuovaBase()
