@@ -4,18 +4,6 @@ Imports System.Text.RegularExpressions
 Public Class Stampa
     Private Shared ReadOnly Scrivania As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
 
-    ' A row of Tabella given as name/value pairs, written through a Recordset on Base.
-    Private Shared Sub Riga(ByVal Tabella As String, ByVal ParamArray Campi() As Object)
-        Dim Rs As New ADODB.Recordset
-        Rs.Open("SELECT * FROM " & Tabella & " WHERE 0", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
-        Rs.AddNew()
-        For i = 0 To Campi.Length - 1 Step 2
-            Rs.Fields(Campi(i)).Value = Campi(i + 1)
-        Next
-        Rs.Update()
-        Rs.Close()
-    End Sub
-
     ' A company with an intermediary and an aggregated filing with an FA and an SA row, opened from
     ' frmGestioneModello; the templates beside the database as start.sh puts them.
     Private Shared Function Modello() As frmModello
@@ -26,10 +14,10 @@ Public Class Stampa
             File.Copy(p, Path.Combine(Pagine, Path.GetFileName(p)), True)
         Next
         NuovaAzienda(Intermediario:="RSSMRA80A01H501U", NumeroCaf:="00000", NomeIntermediario:="Studio Rossi")
-        Riga("AB_FRONTESPIZIO", "CodiceAna", CodAnaAzienda, "ANNO", "2016", "TIPOINVIO", "0", "TIPO_DATI", "A", "DATAIMPEGNO", "15/02/2017", "TIPO_IMPEGNO", "1")
+        Esegui("INSERT INTO AB_FRONTESPIZIO (CodiceAna, ANNO, TIPOINVIO, TIPO_DATI, DATAIMPEGNO, TIPO_IMPEGNO) VALUES (@p0, '2016', '0', 'A', '15/02/2017', '1')", CodAnaAzienda)
         Dim ID = Valore("SELECT MAX(ID) FROM AB_FRONTESPIZIO")
-        Riga("FA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "PIVA", "00000010215", "N_ATTIVE", 2, "ATTIVE_IMPONIBILE", 1234, "ATTIVE_IMPOSTA", 271)
-        Riga("SA", "ID", ID, "CodiceAna", CodAnaAzienda, "PROGRESSIVO", 1, "CF", "VRDLGU70A01A944X", "N_OPERAZIONI", 1, "IMPORTO", 5678)
+        Esegui("INSERT INTO FA (ID, CodiceAna, PROGRESSIVO, PIVA, N_ATTIVE, ATTIVE_IMPONIBILE, ATTIVE_IMPOSTA) VALUES (@p0, @p1, 1, '00000010215', 2, 1234, 271)", ID, CodAnaAzienda)
+        Esegui("INSERT INTO SA (ID, CodiceAna, PROGRESSIVO, CF, N_OPERAZIONI, IMPORTO) VALUES (@p0, @p1, 1, 'VRDLGU70A01A944X', 1, 5678)", ID, CodAnaAzienda)
         Return Apri("A")
     End Function
 

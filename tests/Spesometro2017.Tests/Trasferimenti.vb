@@ -26,12 +26,22 @@ Public Class Trasferimenti
     End Function
 
     ' A wrong column count is refused; a right file becomes FE rows with the section's totals.
+    ' A date of 2016 as the grids show it.
+    Private Shared Function Il(ByVal Mese As Integer, ByVal Giorno As Integer) As String
+        Return FormatDateTime(New Date(2016, Mese, Giorno), DateFormat.ShortDate)
+    End Function
+
+    ' Each row of a section grid as its non-empty cells (after the first) joined by spaces.
+    Private Shared Function Righe(ByVal g As Janus.Windows.GridEX.GridEX) As String()
+        Return g.GetDataRows().Select(Function(r) String.Join(" ", Enumerable.Range(1, g.RootTable.Columns.Count - 1).Select(Function(k) CStr(r.Cells(k).Value)).Where(Function(v) v <> ""))).ToArray()
+    End Function
+
     <Fact>
     Public Sub ImportaCSV()
         Dim m = ApriModello("D")
         Dim Csv = Path.Combine(Path.GetTempPath(), "fe.csv")
-        For Each Righe In {"1;2;3;4;5;6;7;8;9;10", "01234567897;;;;;;01/02/2017;03/02/2017;12;1000;220"}
-            File.WriteAllLines(Csv, {"intestazione;" & Righe.Substring(Righe.IndexOf(";") + 1), Righe})
+        For Each Dati As String In {"1;2;3;4;5;6;7;8;9;10", "01234567897;;;;;;01/02/2017;03/02/2017;12;1000;220"}
+            File.WriteAllLines(Csv, {"intestazione;" & Dati.Substring(Dati.IndexOf(";") + 1), Dati})
             Quando(Of frmImportaCSV)(Sub(c)
                                          c.optModelloFE.Checked = True
                                          ScegliFile(Csv)
@@ -76,8 +86,8 @@ Public Class Trasferimenti
             a.cmdCSV.PerformClick()
             Assert.Equal(11, Attesi.Count)
             For Each e In Attesi
-                Dim Righe = File.ReadAllLines(e.Key)
-                Assert.Equal({e.Value, e.Value}, Righe.Select(Function(r) r.Split(";"c).Length))
+                Dim Linee = File.ReadAllLines(e.Key)
+                Assert.Equal({e.Value, e.Value}, Linee.Select(Function(r) r.Split(";"c).Length))
             Next
         Finally
             Ripristina()
@@ -205,8 +215,6 @@ Public Class Trasferimenti
             "('1','2016','2016',5,1,'VE',1,4,'C3','NI',700,0,0,0,0,0,0,0,'2016-08-01','2016-08-01','14');" &
             "INSERT INTO CorrispettiviGest3000 VALUES ('1','2016','RSSMRA80A01H501U','2016-07-01',4000)")
         Dim Ripristina = Imposta("AbaAziendale|Costanti|CartellaProgramma|" & Path.GetTempPath(), "AbaAziendale|Costanti|TipoServer|ACCESS", "AbaAziendale|Costanti|PathDBAccess|" & Db)
-        Dim Il = Function(Mese As Integer, Giorno As Integer) FormatDateTime(New Date(2016, Mese, Giorno), DateFormat.ShortDate)
-        Dim Righe = Function(g As Janus.Windows.GridEX.GridEX) g.GetDataRows().Select(Function(r) String.Join(" ", Enumerable.Range(1, g.RootTable.Columns.Count - 1).Select(Function(k) CStr(r.Cells(k).Value)).Where(Function(v) v <> ""))).ToArray()
         Try
             For Each Tipo In {"A", "D"}
                 Dim m = ApriCollegata(Tipo, True, False, False, DialogResult.Yes, DialogResult.No, DialogResult.OK)
@@ -251,8 +259,6 @@ Public Class Trasferimenti
             "(1, 3, '1', 11, 'Senza dati', '2016-04-01', 'F13', '22', 200, 44, NULL, 0, 0), (1, 9, '1', 10, 'Beta spa', '2015-12-01', 'F99', '22', 9, 9, NULL, 0, 0);" &
             "INSERT INTO TESTATEDOCACQ (CODICEAZ, NTestata, TIPODOC, CODICEANA, RAGIONESOCIALE, DataFattura, DataOperazione, NumeroFattura, CodIVA1, Imponibile1, Imposta1) VALUES " &
             "(1, 4, 'A', 20, 'Forn srl', '2016-05-01', '2016-05-02', 'A7', '22', 300, 66)"
-        Dim Il = Function(Mese As Integer, Giorno As Integer) FormatDateTime(New Date(2016, Mese, Giorno), DateFormat.ShortDate)
-        Dim Righe = Function(g As Janus.Windows.GridEX.GridEX) g.GetDataRows().Select(Function(r) String.Join(" ", Enumerable.Range(1, g.RootTable.Columns.Count - 1).Select(Function(k) CStr(r.Cells(k).Value)).Where(Function(v) v <> ""))).ToArray()
         For Each Programma In {"Fatturazione|DatiNET.mdb|Gestionale", "Parcellazione|DatiParcNET.mdb|Parcellazione"}
             Dim p = Programma.Split("|"c)
             Dim Cartella = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
