@@ -1258,6 +1258,8 @@ gest_error:
 
         End If
 
+        frmModello.CalcolaTotali(Griglia)
+
         '###################################################################
         'ELENCO FATTURE EMESSE A SOGGETTI ESTERI
 
@@ -1437,6 +1439,8 @@ gest_error:
             RR.Close()
 
         Next
+
+        frmModello.CalcolaTotali(Griglia)
 
         '###################################################################
         'ELENCO FATTURE RICEVUTE DA SOGGETTI ESTERI

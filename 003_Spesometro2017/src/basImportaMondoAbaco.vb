@@ -1967,6 +1967,8 @@ ERR_ImportaAggregati:
         Loop
         rsSorgente.Close()
 
+        frmModello.CalcolaTotali(Item)
+
         ' ##############################################################################################################################
         Item = frmModello.rptcSE
 

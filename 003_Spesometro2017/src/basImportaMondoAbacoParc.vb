@@ -1631,6 +1631,7 @@ Errore:
       rs.MoveNext()
     Loop
     rs.Close()
+    frmModello.CalcolaTotali(rpt)
     '+*****************+
     rpt = frmModello.rptcSE
     ' Purchase headers of type N from foreign suppliers go into rptcSE.

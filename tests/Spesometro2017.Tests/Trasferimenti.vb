@@ -191,8 +191,8 @@ Public Class Trasferimenti
 
     ' Offered when a new filing opens, from the Abaco database registered in the settings, for 2016: type A gives one FA row
     ' per customer/supplier (sales, purchases, credit notes), SA from receipts of 3600 or more and BL for a black-list
-    ' customer; type D one row per document in FE, FR, NE and DF. An excluded VAT code is left out; a customer without
-    ' VAT number or tax code is logged.
+    ' customer; type D one row per document in FE, FR, NE, DF and FN, whose counters and marks are saved. An excluded VAT
+    ' code is left out; a customer without VAT number or tax code is logged.
     <Fact>
     Public Sub ImportaDaAbaco()
         Dim Db = CreaDatabase(
@@ -213,7 +213,7 @@ Public Class Trasferimenti
             "('1','2016','2016',3,1,'AQ',1,1,'C1','22',300,66,0,0,0,0,0,0,'2016-05-01','2016-05-02','A7')," &
             "('1','2016','2016',4,1,'VE',1,3,'C1','22',100,22,1,0,0,0,0,0,'2016-06-01','2016-06-01','N1')," &
             "('1','2016','2016',5,1,'VE',1,4,'C3','NI',700,0,0,0,0,0,0,0,'2016-08-01','2016-08-01','14');" &
-            "INSERT INTO CorrispettiviGest3000 VALUES ('1','2016','RSSMRA80A01H501U','2016-07-01',4000)")
+            "INSERT INTO CorrispettiviGest3000 VALUES ('1','2016','RSSMRA80A01H501U','2016-07-01',4000), ('1','2016','RSSMRA80A01H501U','2016-09-01',3600)")
         Dim Ripristina = Imposta("AbaAziendale|Costanti|CartellaProgramma|" & Path.GetTempPath(), "AbaAziendale|Costanti|TipoServer|ACCESS", "AbaAziendale|Costanti|PathDBAccess|" & Db)
         Try
             For Each Tipo In {"A", "D"}
@@ -221,13 +221,15 @@ Public Class Trasferimenti
                 Assert.Equal("Vuoi importare i quadri da Jalvevio Enterprise?", Messaggi(0))
                 If Tipo = "A" Then
                     Assert.Equal({"00000010215 1 2 1000 220 0 0 0 300 66 0 100 22", "1 0 200 44 0 0 0 0 0 0 0 0"}, Righe(m.rptcFA))
-                    Assert.Equal({"RSSMRA80A01H501U 1 4000"}, Righe(m.rptcSA))
+                    Assert.Equal({"RSSMRA80A01H501U 2 7600"}, Righe(m.rptcSA))
                     Assert.Equal({"Gamma ltd Panama 051 Main St 1"}, Righe(m.rptcBL).Select(Function(r) r.Substring(0, 30)))
                 Else
                     Assert.Equal({"00000010215 " & Il(3, 1) & " " & Il(3, 1) & " 12 1000 220", Il(4, 1) & " " & Il(4, 1) & " 13 200 44"}, Righe(m.rptcFE))
                     Assert.Equal({"00000010215 " & Il(5, 1) & " " & Il(5, 2) & " 300 66"}, Righe(m.rptcFR))
                     Assert.Equal({"00000010215 " & Il(6, 1) & " " & Il(6, 1) & " N1 100 22"}, Righe(m.rptcNE))
-                    Assert.Equal({"RSSMRA80A01H501U " & Il(7, 1) & " 4000"}, Righe(m.rptcDF))
+                    Assert.Equal({"RSSMRA80A01H501U " & Il(7, 1) & " 4000", "RSSMRA80A01H501U " & Il(9, 1) & " 3600"}, Righe(m.rptcDF))
+                    Comando(m, "cmdSalva", DialogResult.No)
+                    Assert.Equal("2 1 1 1", CStr(Valore("SELECT DF008 || ' ' || DF || ' ' || FN009 || ' ' || FN FROM AB_FRONTESPIZIO")))
                 End If
                 Assert.Contains("codice anagrafico C2 non ha né partita iva né codice fiscale", File.ReadAllText(Diario))
                 Assert.StartsWith("Riscontrate anomalie", Messaggi(1))
@@ -242,8 +244,8 @@ Public Class Trasferimenti
     End Sub
 
     ' Offered when the new filing opens, from the invoicing program (DatiNET.mdb) and from the fees program (DatiParcNET.mdb)
-    ' found through the settings: invoices issued and received and credit notes of 2016; an excluded VAT code is left out and
-    ' a customer without VAT number or tax code logged.
+    ' found through the settings: invoices issued and received and credit notes of 2016, a foreign customer's invoice in FN
+    ' (its counter and mark saved); an excluded VAT code is left out and a customer without VAT number or tax code logged.
     <Fact>
     Public Sub ImportaDaGestionaleEParcellazione()
         Dim Testate = "(CODICEAZ INTEGER, NTestata INTEGER, TIPODOC TEXT, CODICEANA INTEGER, RAGIONESOCIALE TEXT, DataFattura DATETIME, DataOperazione DATETIME, NumeroFattura TEXT, " &
@@ -252,11 +254,12 @@ Public Class Trasferimenti
         Dim Sql = "CREATE TABLE TESTATEDOC " & Testate & "CREATE TABLE TESTATEDOCACQ " & Testate & "CREATE TABLE CLIENTI " & Anagrafe & "CREATE TABLE FORNITORI " & Anagrafe &
             "CREATE TABLE StatiEsteri (ID INTEGER, CodiceStato TEXT, BL BOOLEAN, IntraUE BOOLEAN); CREATE TABLE CodiciIVA (CodiceIVA TEXT, Tipo TEXT); CREATE TABLE Aziende (CODICEAZ INTEGER);" &
             "INSERT INTO CodiciIVA VALUES ('22', 'Imponibile'), ('ES', 'Escluso');" &
-            "INSERT INTO CLIENTI (CodiceAna, PartitaIVA, CodiceFiscale, RagioneSociale) VALUES (10, '00000010215', '', 'Beta spa'), (11, '', '', 'Senza dati');" &
+            "INSERT INTO CLIENTI (CodiceAna, PartitaIVA, CodiceFiscale, RagioneSociale, CODICESTERO) VALUES (10, '00000010215', '', 'Beta spa', NULL), (11, '', '', 'Senza dati', NULL), (12, 'EC123', '', 'Omega sa', 6);" &
+            "INSERT INTO StatiEsteri VALUES (6, '040', 0, 0);" &
             "INSERT INTO FORNITORI (CodiceAna, PartitaIVA, CodiceFiscale, RagioneSociale) VALUES (20, '01234567897', '', 'Forn srl');" &
             "INSERT INTO TESTATEDOC (CODICEAZ, NTestata, TIPODOC, CODICEANA, RAGIONESOCIALE, DataFattura, NumeroFattura, CodIVA1, Imponibile1, Imposta1, CodIVA2, Imponibile2, Imposta2) VALUES " &
             "(1, 1, '1', 10, 'Beta spa', '2016-03-01', 'F12', '22', 1000, 220, 'ES', 50, 0), (1, 2, '2', 10, 'Beta spa', '2016-06-01', 'N1', '22', 100, 22, NULL, 0, 0), " &
-            "(1, 3, '1', 11, 'Senza dati', '2016-04-01', 'F13', '22', 200, 44, NULL, 0, 0), (1, 9, '1', 10, 'Beta spa', '2015-12-01', 'F99', '22', 9, 9, NULL, 0, 0);" &
+            "(1, 3, '1', 11, 'Senza dati', '2016-04-01', 'F13', '22', 200, 44, NULL, 0, 0), (1, 9, '1', 10, 'Beta spa', '2015-12-01', 'F99', '22', 9, 9, NULL, 0, 0), (1, 5, '1', 12, 'Omega sa', '2016-07-01', 'F14', '22', 500, 0, NULL, 0, 0);" &
             "INSERT INTO TESTATEDOCACQ (CODICEAZ, NTestata, TIPODOC, CODICEANA, RAGIONESOCIALE, DataFattura, DataOperazione, NumeroFattura, CodIVA1, Imponibile1, Imposta1) VALUES " &
             "(1, 4, 'A', 20, 'Forn srl', '2016-05-01', '2016-05-02', 'A7', '22', 300, 66)"
         For Each Programma In {"Fatturazione|DatiNET.mdb|Gestionale", "Parcellazione|DatiParcNET.mdb|Parcellazione"}
@@ -271,6 +274,8 @@ Public Class Trasferimenti
                 Assert.Equal({"00000010215 " & Il(3, 1) & " " & Il(3, 1) & " F12 1000 220", Il(4, 1) & " " & Il(4, 1) & " F13 200 44"}, Righe(m.rptcFE))
                 Assert.Equal({"01234567897 " & Il(5, 1) & " " & Il(5, 2) & " 300 66"}, Righe(m.rptcFR))
                 Assert.Equal({"00000010215 " & Il(6, 1) & " " & Il(6, 1) & " N1 100 22"}, Righe(m.rptcNE))
+                Comando(m, "cmdSalva", DialogResult.No)
+                Assert.Equal("1 1", CStr(Valore("SELECT FN009 || ' ' || FN FROM AB_FRONTESPIZIO")))
                 Assert.Contains("Senza dati non ha né partita iva né codice fiscale", File.ReadAllText(Diario))
                 Assert.StartsWith("Riscontrate anomalie", Messaggi(1))
             Finally
