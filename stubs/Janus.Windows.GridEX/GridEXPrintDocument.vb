@@ -24,7 +24,9 @@ Public Class GridEXPrintDocument
 
     Protected Overrides Sub OnPrintPage(e As PrintPageEventArgs)
         MyBase.OnPrintPage(e)
-        Dim g = e.Graphics, m = e.MarginBounds, f = GridEX.Font
+        ' The page actually drawn, less the margins: Mono gives a landscape document landscape MarginBounds on a portrait page.
+        Dim p = e.PageBounds, n = e.PageSettings.Margins
+        Dim g = e.Graphics, m As New Rectangle(p.Left + n.Left, p.Top + n.Top, p.Width - n.Left - n.Right, p.Height - n.Top - n.Bottom), f = GridEX.Font
         Dim h = f.GetHeight(g) + 4
         Dim cols = GridEX.VisibleColumns(), rows = GridEX.Items
         Dim total = Math.Max(1, cols.Sum(Function(c) c.Width))
