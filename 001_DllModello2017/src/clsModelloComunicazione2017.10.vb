@@ -51,11 +51,16 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
             ' FormatNumber throws on a non-numeric value, including an empty string, and the Catch
-            ' is silent. If the first amount fails, the second one is skipped as well, so both
-            ' boxes of the pair stay blank. FormatNumber(x, 0) rounds to whole units using the
+            ' is silent. Each amount of the pair has its own Try, so a failing value leaves only
+            ' its own box blank. FormatNumber(x, 0) rounds to whole units using the
             ' current culture's grouping, e.g. "12345.6" becomes "12.346" under an Italian
             ' culture.
             MyDoc.ShowTextAt(144, 240, FormattaADestra(FormatNumber(Dato(22), 0), 30, ""))
+        Catch ex As Exception
+
+        End Try
+
+        Try
             MyDoc.ShowTextAt(282, 240, FormattaADestra(FormatNumber(Dato(23), 0), 30, ""))
         Catch ex As Exception
 
