@@ -74,7 +74,8 @@ Partial Public Class clsModelloComunicazione2017
                 Next
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Information, "SalvaDocumento")
+            Exit Sub
         End Try
 
         Try
