@@ -236,26 +236,26 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(458, 193, Dato(16))
         oDoc.ShowTextAt(538, 193, Dato(17))
 
-        ' One Try covers every amount on this page. The first non-numeric value stops all the
-        ' amounts after it, but the ones already written stay on the page.
+        ' Each amount is written on its own, so a non-numeric value leaves only its own box
+        ' empty and the amounts after it are still written.
         Try
 
-            oDoc.ShowTextAt(138, 240, FormattaADestra(FormatNumber(Dato(18), 0), 30, ""))
-            oDoc.ShowTextAt(448, 240, FormattaADestra(FormatNumber(Dato(19), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 240, Dato(18))
+            ScriviImporto(oDoc, 448, 240, Dato(19))
 
-            oDoc.ShowTextAt(138, 289, FormattaADestra(FormatNumber(Dato(20), 0), 30, ""))
-            oDoc.ShowTextAt(448, 289, FormattaADestra(FormatNumber(Dato(21), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 289, Dato(20))
+            ScriviImporto(oDoc, 448, 289, Dato(21))
 
-            oDoc.ShowTextAt(138, 324, FormattaADestra(FormatNumber(Dato(22), 0), 30, ""))
-            oDoc.ShowTextAt(448, 324, FormattaADestra(FormatNumber(Dato(23), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 324, Dato(22))
+            ScriviImporto(oDoc, 448, 324, Dato(23))
 
-            oDoc.ShowTextAt(138, 374, FormattaADestra(FormatNumber(Dato(24), 0), 30, ""))
-            oDoc.ShowTextAt(448, 374, FormattaADestra(FormatNumber(Dato(25), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 374, Dato(24))
+            ScriviImporto(oDoc, 448, 374, Dato(25))
 
-            oDoc.ShowTextAt(138, 410, FormattaADestra(FormatNumber(Dato(26), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 410, Dato(26))
 
-            oDoc.ShowTextAt(138, 444, FormattaADestra(FormatNumber(Dato(27), 0), 30, ""))
-            oDoc.ShowTextAt(448, 444, FormattaADestra(FormatNumber(Dato(28), 0), 30, ""))
+            ScriviImporto(oDoc, 138, 444, Dato(27))
+            ScriviImporto(oDoc, 448, 444, Dato(28))
 
         Catch ex As Exception
 
@@ -273,6 +273,14 @@ Partial Public Class clsModelloComunicazione2017
         Try
             FormB.Refresh()
             FormB.PBar.Refresh()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub ScriviImporto(ByVal oDoc As PDFCreatorPilotLib.PDFDocument4, ByVal PosX As Integer, ByVal PosY As Integer, ByVal Valore As String)
+        Try
+            oDoc.ShowTextAt(PosX, PosY, FormattaADestra(FormatNumber(Valore, 0), 30, ""))
         Catch ex As Exception
 
         End Try
