@@ -89,16 +89,15 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            ' One Try covers both withholding amounts. If Dato(13) is not numeric, FormatNumber
-            ' throws, and the second amount is not written either. The error is swallowed and the
-            ' rest of the page is still filled. FormatNumber with 0 decimals rounds the amount and
-            ' adds the current culture's group separators before FormattaADestra gets it with
-            ' width 30.
-            dd.ShowTextAt(328, 108, FormattaADestra(FormatNumber(Dato(13), 0), 30, ""))
+            ' Each withholding amount is written on its own, so one that is not numeric, such as an
+            ' empty one, leaves only its own box blank. FormatNumber with 0 decimals rounds the
+            ' amount and adds the current culture's group separators before FormattaADestra gets it
+            ' with width 30.
+            ScriviImporto(dd, 328, 108, Dato(13))
 
 
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 108, FormattaADestra(FormatNumber(Dato(14), 0), 30, ""))
+            ScriviImporto(dd, 450, 108, Dato(14))
         Catch ex As Exception
 
         End Try
@@ -150,9 +149,9 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            dd.ShowTextAt(328, 180, FormattaADestra(FormatNumber(Dato(26), 0), 30, ""))
+            ScriviImporto(dd, 328, 180, Dato(26))
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 180, FormattaADestra(FormatNumber(Dato(27), 0), 30, ""))
+            ScriviImporto(dd, 450, 180, Dato(27))
         Catch ex As Exception
 
         End Try
@@ -200,9 +199,9 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            dd.ShowTextAt(328, 252, FormattaADestra(FormatNumber(Dato(39), 0), 30, ""))
+            ScriviImporto(dd, 328, 252, Dato(39))
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 252, FormattaADestra(FormatNumber(Dato(40), 0), 30, ""))
+            ScriviImporto(dd, 450, 252, Dato(40))
         Catch ex As Exception
 
         End Try
@@ -250,9 +249,9 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            dd.ShowTextAt(328, 322, FormattaADestra(FormatNumber(Dato(52), 0), 30, ""))
+            ScriviImporto(dd, 328, 322, Dato(52))
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 322, FormattaADestra(FormatNumber(Dato(53), 0), 30, ""))
+            ScriviImporto(dd, 450, 322, Dato(53))
         Catch ex As Exception
 
         End Try
@@ -300,9 +299,9 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            dd.ShowTextAt(328, 394, FormattaADestra(FormatNumber(Dato(65), 0), 30, ""))
+            ScriviImporto(dd, 328, 394, Dato(65))
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 394, FormattaADestra(FormatNumber(Dato(66), 0), 30, ""))
+            ScriviImporto(dd, 450, 394, Dato(66))
         Catch ex As Exception
 
         End Try
@@ -350,9 +349,9 @@ Partial Public Class clsModelloComunicazione2017
         'Importo ritenute a titolo d'imposta
         Try
 
-            dd.ShowTextAt(328, 468, FormattaADestra(FormatNumber(Dato(78), 0), 30, ""))
+            ScriviImporto(dd, 328, 468, Dato(78))
             'Importo altre ritenute indicate 
-            dd.ShowTextAt(450, 468, FormattaADestra(FormatNumber(Dato(79), 0), 30, ""))
+            ScriviImporto(dd, 450, 468, Dato(79))
         Catch ex As Exception
 
         End Try
