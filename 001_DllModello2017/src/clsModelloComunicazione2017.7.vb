@@ -64,10 +64,13 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 98, Dato(9))
         oDoc.ShowTextAt(410, 98, Dato(10))
         ' FormatNumber throws on a value that is not numeric, including an empty string. If the
-        ' first amount fails, the second is skipped as well, and the page still gets written. With
+        ' first amount fails, the second is still placed, and the page still gets written. With
         ' 0 decimals the value is rounded and grouped according to the current culture.
         Try
             oDoc.ShowTextAt(134, 120, FormattaADestra((FormatNumber((Dato(11)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 120, FormattaADestra((FormatNumber((Dato(12)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -96,6 +99,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 182, Dato(21))
         Try
             oDoc.ShowTextAt(134, 206, FormattaADestra((FormatNumber((Dato(22)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 206, FormattaADestra((FormatNumber((Dato(23)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -123,6 +129,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 266, Dato(32))
         Try
             oDoc.ShowTextAt(134, 288, FormattaADestra((FormatNumber((Dato(33)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 288, FormattaADestra((FormatNumber((Dato(34)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -150,6 +159,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 350, Dato(43))
         Try
             oDoc.ShowTextAt(134, 370, FormattaADestra((FormatNumber((Dato(44)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 370, FormattaADestra((FormatNumber((Dato(45)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -177,6 +189,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 434, Dato(54))
         Try
             oDoc.ShowTextAt(134, 456, FormattaADestra((FormatNumber((Dato(55)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 456, FormattaADestra((FormatNumber((Dato(56)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -204,6 +219,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 518, Dato(65))
         Try
             oDoc.ShowTextAt(134, 540, FormattaADestra((FormatNumber((Dato(66)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 540, FormattaADestra((FormatNumber((Dato(67)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -231,6 +249,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 602, Dato(76))
         Try
             oDoc.ShowTextAt(134, 624, FormattaADestra((FormatNumber((Dato(77)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 624, FormattaADestra((FormatNumber((Dato(78)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -258,6 +279,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 686, Dato(87))
         Try
             oDoc.ShowTextAt(134, 708, FormattaADestra((FormatNumber((Dato(88)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 708, FormattaADestra((FormatNumber((Dato(89)), 0)), 30, ""))
         Catch ex As Exception
 
@@ -285,6 +309,9 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(410, 770, Dato(98))
         Try
             oDoc.ShowTextAt(134, 790, FormattaADestra((FormatNumber((Dato(99)), 0)), 30, ""))
+        Catch ex As Exception
+        End Try
+        Try
             oDoc.ShowTextAt(266, 790, FormattaADestra((FormatNumber((Dato(100)), 0)), 30, ""))
         Catch ex As Exception
 
