@@ -59,10 +59,14 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(410, 98, Dato(10))
 
         ' FormatNumber rounds to whole units with group separators, so "1234.56" gives "1,235"
-        ' under an en-US culture. A non-numeric value such as an empty string throws. Both amounts
-        ' share this Try, so a failure on the first also leaves the second blank.
+        ' under an en-US culture. A non-numeric value such as an empty string throws. Each amount
+        ' has its own Try, so a failure on the first leaves only that box blank.
         Try
             doc.ShowTextAt(134, 120, FormattaADestra(FormatNumber(Dato(11), 0), 50, ""))
+        Catch ex As Exception
+
+        End Try
+        Try
             doc.ShowTextAt(266, 120, FormattaADestra(FormatNumber(Dato(12), 0), 50, ""))
         Catch ex As Exception
 
@@ -133,8 +137,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(474, 74, Dato(7))
         doc.ShowTextAt(505, 74, Dato(8))
 
-        ' Amounts sit about 22 points below their row. As on the previous page, a bad first amount
-        ' also leaves the second blank.
+        ' Amounts sit about 22 points below their row. A bad first amount also leaves the second
+        ' blank.
         Try
             doc.ShowTextAt(144, 96, FormattaADestra(FormatNumber(Dato(9), 0), 30, ""))
             doc.ShowTextAt(268, 96, FormattaADestra(FormatNumber(Dato(10), 0), 30, ""))
