@@ -280,19 +280,29 @@ Public Class clsModelloImpegnoATrasmettere2017
         End If
 
         'Indirizzo E-mail
-        Dato(24) = rsDati.Fields("EMAIL").Value
+        If Not IsDBNull(rsDati.Fields("EMAIL").Value) Then
+          Dato(24) = rsDati.Fields("EMAIL").Value
+        End If
 
         'Telefono
-        Dato(25) = rsDati.Fields("TELEFONO").Value
+        If Not IsDBNull(rsDati.Fields("TELEFONO").Value) Then
+          Dato(25) = rsDati.Fields("TELEFONO").Value
+        End If
 
         'Fax
-        Dato(26) = rsDati.Fields("FAX").Value
+        If Not IsDBNull(rsDati.Fields("FAX").Value) Then
+          Dato(26) = rsDati.Fields("FAX").Value
+        End If
 
         'Cognome
-        Dato(27) = rsDati.Fields("COGNOME").Value
+        If Not IsDBNull(rsDati.Fields("COGNOME").Value) Then
+          Dato(27) = rsDati.Fields("COGNOME").Value
+        End If
 
         'Nome
-        Dato(28) = rsDati.Fields("NOME").Value
+        If Not IsDBNull(rsDati.Fields("NOME").Value) Then
+          Dato(28) = rsDati.Fields("NOME").Value
+        End If
 
         'Sesso
         Select Case rsDati.Fields("SESSO").Value
@@ -315,15 +325,17 @@ Public Class clsModelloImpegnoATrasmettere2017
         End Try
 
         'Comune Di Nascita
-        Dato(34) = CStr(rsDati.Fields("COMUNENASCITA").Value)
+        Dato(34) = rsDati.Fields("COMUNENASCITA").Value & ""
 
         'Provincia Di Nascita
-        Dato(35) = CStr(rsDati.Fields("PROVINCIANASCITA").Value)
+        Dato(35) = rsDati.Fields("PROVINCIANASCITA").Value & ""
 
         'R_S
-        Dato(36) = CStr(rsDati.Fields("RS").Value)
+        Dato(36) = rsDati.Fields("RS").Value & ""
 
-        CFDD = rsDati.Fields("DDCodiceFiscale").Value
+        If Not IsDBNull(rsDati.Fields("DDCodiceFiscale").Value) Then
+          CFDD = rsDati.Fields("DDCodiceFiscale").Value
+        End If
         If Len(CFDD) > 0 Then
           For j = 1 To CFDD.Length
             CodiceFiscaleDDSpezzato(j - 1) = Mid(CFDD, (j), 1)
@@ -383,19 +395,21 @@ Public Class clsModelloImpegnoATrasmettere2017
         End If
 
         'Comune
-        Dato(52) = CStr(rsDati.Fields("DDCOMUNENASCITA").Value)
+        Dato(52) = rsDati.Fields("DDCOMUNENASCITA").Value & ""
 
         'Provincia
-        Dato(53) = CStr(rsDati.Fields("DDPROVINCIANASCITA").Value)
+        Dato(53) = rsDati.Fields("DDPROVINCIANASCITA").Value & ""
 
         'R_S
-        Dato(54) = CStr(rsDati.Fields("DDRS").Value)
+        Dato(54) = rsDati.Fields("DDRS").Value & ""
 
         'Socio Di Minoranza
         Dato(55) = ""
 
         'Intermediario
-        CFINT = rsDati.Fields("INTERMEDIARIOCF").Value
+        If Not IsDBNull(rsDati.Fields("INTERMEDIARIOCF").Value) Then
+          CFINT = rsDati.Fields("INTERMEDIARIOCF").Value
+        End If
         If Len(CFINT) > 0 Then
           For j = 1 To CFINT.Length
             CodiceFiscaleINTSpezzato(j - 1) = Mid(CFINT, (j), 1)
@@ -459,6 +473,10 @@ Public Class clsModelloImpegnoATrasmettere2017
       Base = Nothing
     Catch ex As Exception
       MsgBox("Errore " + ex.Message)
+      If Base IsNot Nothing Then
+        If Base.State <> ObjectStateEnum.adStateClosed Then Base.Close()
+        Base = Nothing
+      End If
     End Try
   End Sub
 

@@ -30,6 +30,15 @@ End Enum
 Public Enum ParameterDirectionEnum
     adParamInput = 1
 End Enum
+Public Enum ObjectStateEnum
+    adStateClosed = 0
+    adStateOpen = 1
+End Enum
+Public Enum EditModeEnum
+    adEditNone = 0
+    adEditInProgress = 1
+    adEditAdd = 2
+End Enum
 
 Public Class Connection
     Public ConnectionString As String
@@ -48,6 +57,12 @@ Public Class Connection
         If Db IsNot Nothing Then Db.Close()
         Db = Nothing
     End Sub
+
+    Public ReadOnly Property State As ObjectStateEnum
+        Get
+            Return If(Db Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+        End Get
+    End Property
 
     Public Sub Execute(sql As String)
         Using c = Cmd(Jet(sql))
@@ -77,7 +92,7 @@ End Class
 Public Class Recordset
     Friend Names As New List(Of String), Types As New List(Of Type), Decl As New List(Of String)
     Friend Rows As New List(Of Object()), Pos As Integer
-    Private Cn As Connection, Tbl As String, IsNew As Boolean, Dirty As New List(Of Integer)
+    Private Cn As Connection, Tbl As String, IsNew As Boolean, Dirty As New List(Of Integer), Orig As Object()
 
     ' Source: SQL text, a bare [table] or a Command; the row set is read whole, rowid kept for Update.
     Public Sub Open(Source As Object, Optional ActiveConnection As Connection = Nothing, Optional CursorType As Integer = -1, Optional LockType As Integer = -1, Optional Options As Integer = -1)
@@ -127,6 +142,27 @@ Public Class Recordset
         Pos = 0 : IsNew = False : Cn = Nothing
     End Sub
 
+    Public ReadOnly Property State As ObjectStateEnum
+        Get
+            Return If(Cn Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+        End Get
+    End Property
+    Public ReadOnly Property EditMode As EditModeEnum
+        Get
+            Return If(IsNew, EditModeEnum.adEditAdd, If(Dirty.Count > 0, EditModeEnum.adEditInProgress, EditModeEnum.adEditNone))
+        End Get
+    End Property
+
+    ' Drops the pending new row, or puts back the values the current row had before its edit.
+    Public Sub CancelUpdate()
+        If IsNew Then
+            Rows.RemoveAt(Pos)
+        ElseIf Dirty.Count > 0 Then
+            Rows(Pos) = Orig
+        End If
+        Dirty.Clear() : IsNew = False
+    End Sub
+
     Public ReadOnly Property EOF As Boolean
         Get
             Return Pos >= Rows.Count
@@ -173,6 +209,7 @@ Public Class Recordset
 
     Friend Sub SetValue(i As Integer, v As Object)
         If v Is Nothing OrElse IsDBNull(v) Then v = DBNull.Value Else v = CTypeDynamic(v, Types(i))
+        If Not IsNew AndAlso Dirty.Count = 0 Then Orig = CType(Rows(Pos).Clone(), Object())
         Rows(Pos)(i) = v
         If Not Dirty.Contains(i) Then Dirty.Add(i)
     End Sub
