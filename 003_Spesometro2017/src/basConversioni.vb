@@ -121,6 +121,7 @@ ERR_Conversioni:
         ' A missing key reads as "No", so the copy is attempted when the flag was never written.
         ControlloConversione = GetSetting("Spesometro2017", "Costanti", "Conversione2016", "No")
         If ControlloConversione = "No" Then
+            Try
 
             Rec.Open("SELECT * FROM AB_AZIENDE", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             ' The copy runs only into an empty AB_AZIENDE, so existing companies are never
@@ -214,12 +215,25 @@ ERR_Conversioni:
 
             End If
             Rec.Close()
+            Finally
+                ChiudiRecordset(RecCliFor)
+                ChiudiRecordset(Rec2016)
+                ChiudiRecordset(Rec)
+                If BaseConversione2016.State <> ADODB.ObjectStateEnum.adStateClosed Then BaseConversione2016.Close()
+            End Try
 
             ' The flag is set whenever it was "No", even if nothing was copied, so the import is
             ' never attempted again.
             SaveSetting("Spesometro2017", "Costanti", "Conversione2016", "Si")
         End If
 
+    End Sub
+
+
+    Private Sub ChiudiRecordset(ByVal R As ADODB.Recordset)
+        If R.State = ADODB.ObjectStateEnum.adStateClosed Then Exit Sub
+        If R.EditMode <> ADODB.EditModeEnum.adEditNone Then R.CancelUpdate()
+        R.Close()
     End Sub
 
 
@@ -269,6 +283,7 @@ ERR_Conversioni:
         VerificaEsistenzaTabella = True
         Try
             Rec.Open("SELECT TOP 1 * FROM " & NOME & "", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+            Rec.Close()
         Catch ex As Exception
             VerificaEsistenzaTabella = False
         End Try
