@@ -18,7 +18,7 @@ Module basGestioneErrore
             ' Returning "N" stops the caller from resuming.
             If Numero = -2147467259 Then
                 Mess = "Attenzione il server dati non è più in linea. Il programma verrà chiuso. (" & Dadove & " " & Descrizione & ")."
-                MsgBox(Mess, MsgBoxStyle.Exclamation, "Errore di rete o disco")
+                If Not SenzaMessaggio Then MsgBox(Mess, MsgBoxStyle.Exclamation, "Errore di rete o disco")
                 GestioneEr = "N"
 
 
@@ -48,8 +48,8 @@ Module basGestioneErrore
 
 
         Catch ex As Exception
-            ' After this message the "N" default is returned.
-            MsgBox("Errore imprevisto.", vbCritical, "Controllo:")
+            ' After this optional message the "N" default is returned.
+            If Not SenzaMessaggio Then MsgBox("Errore imprevisto.", vbCritical, "Controllo:")
         End Try
 
         GestioneERRORE = GestioneEr
