@@ -701,13 +701,21 @@ Module basImportaAbaco
 
         Exit Sub
 
-' When GestioneERRORE returns "N", the sub ends here. The form stays disabled with the wait
-' cursor, InsRigoDaImportazione stays True and BaseAbaco stays open. Any other answer resumes at
-' the statement after the one that failed.
+' When GestioneERRORE returns "N", the sub ends here after the form is re-enabled, the wait
+' cursor is removed, InsRigoDaImportazione is reset and BaseAbaco is closed. Any other answer
+' resumes at the statement after the one that failed.
 gest_error:
 
         If GestioneERRORE(Err.Number, Err.Description, "Importazione dati aggregati Abaco", False) <> "N" Then
             Resume Next
+        Else
+            InsRigoDaImportazione = False
+            frmModello.stbPanelLeftTempo.Visible = False
+            frmModello.pgbTempo.Visible = False
+            frmModello.Enabled = True
+            frmModello.UseWaitCursor = False
+            frmModello.Cursor = Cursors.Default
+            If BaseAbaco.State <> ObjectStateEnum.adStateClosed Then BaseAbaco.Close()
         End If
 
     End Sub
@@ -1225,7 +1233,7 @@ gest_error:
                 NOpe = 0
                 Importo = 0
 
-                RR1.Close()
+                If RR1.State <> ObjectStateEnum.adStateClosed Then RR1.Close()
 
                 'CodiceFiscale
                 If IsDBNull(RR.Fields("CodiceFiscale").Value) = False Then Dato(1) = VBL(TogliSpazi(RR.Fields("CodiceFiscale").Value), 16)
@@ -1601,13 +1609,12 @@ gest_error:
                             End If
 
                             If IsDBNull(RR.Fields("DataDoc").Value) = False Then Dato(12) = FormatDateTime(RR.Fields("DataDoc").Value, vbGeneralDate)
-                            If IsDBNull(RR.Fields("DataDoc").Value) = False Then Dato(13) = FormatDateTime(RR.Fields("DataOperazione").Value, vbGeneralDate)
-                            If IsDBNull(RR.Fields("DataOperazione").Value) = False Then Dato(14) = FormatDateTime(RR.Fields("DataOperazione").Value, vbGeneralDate)
+                            If IsDBNull(RR.Fields("DataOperazione").Value) = False Then Dato(13) = FormatDateTime(RR.Fields("DataOperazione").Value, vbGeneralDate)
                             If IsDBNull(RR.Fields("NDoc").Value) = False Then Dato(14) = VBL(RR.Fields("NDoc").Value, 10)
                             Dato(15) = VBL(TogliSpazi(ImponRiga), 9)
                             Dato(16) = VBL(TogliSpazi(ImpostaRiga), 9)
 
-                            frmModello.AggiungiRiga(Griglia, False, Dato(1), Dato(2), Dato(3), Dato(4), Dato(5), Dato(6), Dato(7), Dato(8), Dato(9), Dato(10), Dato(11), Dato(12), Dato(13), Dato(15), Dato(16))
+                            frmModello.AggiungiRiga(Griglia, False, Dato(1), Dato(2), Dato(3), Dato(4), Dato(5), Dato(6), Dato(7), Dato(8), Dato(9), Dato(10), Dato(11), Dato(12), Dato(13), Dato(14), Dato(15), Dato(16))
 
                             System.Windows.Forms.Application.DoEvents()
 
@@ -1651,13 +1658,21 @@ gest_error:
 
         Exit Sub
 
-' When GestioneERRORE returns "N", the sub ends here with the form still disabled,
-' InsRigoDaImportazione still True and BaseAbaco open. Any other answer resumes after the failing
-' statement.
+' When GestioneERRORE returns "N", the sub ends here after the form is re-enabled,
+' InsRigoDaImportazione is reset and BaseAbaco is closed. Any other answer resumes after the
+' failing statement.
 gest_error:
 
         If GestioneERRORE(Err.Number, Err.Description, "Importazione dati dettaglio Abaco", False) <> "N" Then
             Resume Next
+        Else
+            InsRigoDaImportazione = False
+            frmModello.stbPanelLeftTempo.Visible = False
+            frmModello.pgbTempo.Visible = False
+            frmModello.Enabled = True
+            frmModello.UseWaitCursor = False
+            frmModello.Cursor = Cursors.Default
+            If BaseAbaco.State <> ObjectStateEnum.adStateClosed Then BaseAbaco.Close()
         End If
 
     End Sub
