@@ -309,6 +309,7 @@ Module basImportaMondoAbaco
                         End If
                     End If
 
+                    ConsideraOUT = False
                     If IsDBNull(rsFornAna.Fields("CodIVA2").Value) = False Then
                         If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA2").Value) = True Then
                             ConsideraOUT = True
@@ -326,6 +327,7 @@ Module basImportaMondoAbaco
                         End If
                     End If
 
+                    ConsideraOUT = False
                     If IsDBNull(rsFornAna.Fields("CodIVA3").Value) = False Then
                         If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA3").Value) = True Then
                             ConsideraOUT = True
@@ -342,6 +344,7 @@ Module basImportaMondoAbaco
                             TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta3").Value
                         End If
                     End If
+                    ConsideraOUT = False
                     If IsDBNull(rsFornAna.Fields("CodIVA4").Value) = False Then
                         If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA4").Value) = True Then
                             ConsideraOUT = True
@@ -358,6 +361,7 @@ Module basImportaMondoAbaco
                             TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta4").Value
                         End If
                     End If
+                    ConsideraOUT = False
                     If IsDBNull(rsFornAna.Fields("CodIVA5").Value) = False Then
                         If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA5").Value) = True Then
                             ConsideraOUT = True
@@ -540,16 +544,17 @@ salta:
                         If ConsideraOUT2 = True Then
                             FatturatoUnivoco2 = True
                             If rsFornAna.Fields("tipodoc").Value = "N" Then
-                                Nnot = Nnot + 1
+                                Nfat = Nfat + 1
                                 Imp_Not = Imp_Not + rsFornAna.Fields("Imponibile1").Value
                                 IVA_Not = IVA_Not + rsFornAna.Fields("Imposta1").Value
                             Else
-                                Nfat = Nfat + 1
+                                Nnot = Nnot + 1
                                 TOT_Fat = TOT_Fat + rsFornAna.Fields("Imponibile1").Value
                                 TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta1").Value
                             End If
                         End If
 
+                        ConsideraOUT2 = False
                         If IsDBNull(rsFornAna.Fields("CodIVA2").Value) = False Then
                             If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA2").Value) = True Then
                                 ConsideraOUT2 = True
@@ -567,6 +572,7 @@ salta:
                             End If
                         End If
 
+                        ConsideraOUT2 = False
                         If IsDBNull(rsFornAna.Fields("CodIVA3").Value) = False Then
                             If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA3").Value) = True Then
                                 ConsideraOUT2 = True
@@ -584,6 +590,7 @@ salta:
                             End If
                         End If
 
+                        ConsideraOUT2 = False
                         If IsDBNull(rsFornAna.Fields("CodIVA4").Value) = False Then
                             If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA4").Value) = True Then
                                 ConsideraOUT2 = True
@@ -600,6 +607,7 @@ salta:
                                 TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta4").Value
                             End If
                         End If
+                        ConsideraOUT2 = False
                         If IsDBNull(rsFornAna.Fields("CodIVA5").Value) = False Then
                             If CodiceIVADaconsiderare(rsFornAna.Fields("CodIVA5").Value) = True Then
                                 ConsideraOUT2 = True
@@ -704,11 +712,10 @@ salta2:
             frmModello.pgbTempo.Value = frmModello.pgbTempo.Minimum
         End If
 
-        If Len(rsSorgente.Fields("PARTITAIVA").Value) = 0 And Len(rsSorgente.Fields("CODICEFISCALE").Value) = 0 Then
-            GoTo salta4
-        End If
-
         Do While Not rsSorgente.EOF
+            If Len(rsSorgente.Fields("PARTITAIVA").Value) = 0 And Len(rsSorgente.Fields("CODICEFISCALE").Value) = 0 Then
+                GoTo salta4
+            End If
 
             FatturatoUnivoco2 = False
 
@@ -1570,6 +1577,7 @@ ERR_ImportaAggregati:
                 ' Foreign suppliers also go to FR when their state has neither the BL flag nor the
                 ' IntraUE flag.
                 If AnaEsteraNoBL_e_NoIntra(rsSorgente.Fields("CODICEANA").Value, "F") = False Then
+                    SvuotaDato()
                     Dim PIVA_CLI As String
                     PIVA_CLI = PIVAAna(CodAnaAzienda, "F")
                     Dim Impon As Long
@@ -1956,6 +1964,7 @@ ERR_ImportaAggregati:
                         Application.DoEvents()
 
                     End If
+                    rsAna.Close()
 
                 End If
 
@@ -2101,6 +2110,7 @@ ERR_ImportaAggregati:
                         Application.DoEvents()
 
                     End If
+                    rsAna.Close()
                 End If
 
             End If
@@ -2140,6 +2150,13 @@ ERR_ImportaDettagliato:
         If GestioneERRORE(Err.Number, Err.Description, "Importazione dati dettaglio Abaco", False) <> "N" Then
             Resume Next
         End If
+        basModulo.InsRigoDaImportazione = False
+        frmModello.stbPanelLeftTempo.Visible = False
+        frmModello.pgbTempo.Visible = False
+        frmModello.Enabled = True
+        frmModello.UseWaitCursor = False
+        frmModello.Cursor = Cursors.Default
+        BaseMondoAbacoFatturazione.Close()
 
     End Sub
     ''' <summary>
