@@ -392,11 +392,11 @@ Errore:
                 ControlloVersione = True
                 Exit Function
             End If
-            If CInt(MinV) < CInt(MinN) Then
+            If CInt(MinV) < CInt(MinN) And Not CInt(MajV) > CInt(MajN) Then
                 ControlloVersione = True
                 Exit Function
             End If
-            If CInt(RevV) < CInt(RevN) Then
+            If CInt(RevV) < CInt(RevN) And Not CInt(MajV) > CInt(MajN) And Not CInt(MinV) > CInt(MinN) Then
                 ControlloVersione = True
                 Exit Function
             End If
@@ -440,12 +440,14 @@ Errore:
         Dim J%
 
         ' J steps past each added quote so it is not counted again: O'Neil becomes O''Neil.
-        For J = 1 To Len(Par)
+        J = 1
+        Do While J <= Len(Par)
             If Mid$(Par, J, 1) = "'" Then
                 Par = Left$(Par, J) & "'" & Mid$(Par, J + 1)
                 J = J + 1
             End If
-        Next J
+            J = J + 1
+        Loop
         FmtSQLPar = Par
     End Function
 
