@@ -236,7 +236,7 @@ Public Class frmBL
                 If optACQ_SERVIZI_NO_RESIDENTI.Checked = False Then
                     If txtP_IMPONIBILE.Value + txtP_IMPORTO_NO_IVA.Value + txtP_IMPOSTA.Value + txtP_NC_IMPONIBILE.Value + txtP_NC_IMPOSTA.Value <> 0 Then
                         MsgBox("Non è possibile indicare un importo nelle operazioni passive se non è un acquisto di servizi da non residenti.", MsgBoxStyle.Exclamation, "Controllo")
-                        optOP_NO_RESIDENTI.Focus()
+                        optACQ_SERVIZI_NO_RESIDENTI.Focus()
                         ControllaDati = False
                         Exit Function
                     End If
@@ -355,19 +355,19 @@ Errore:
         ' CLng makes sure only a number is placed in the SQL text.
         rsTemp.Open("SELECT * FROM [_ANA_CLI_FOR] WHERE ID=" & CLng(ID) & "" & "", Base, ADODB.CursorTypeEnum.adOpenForwardOnly, ADODB.LockTypeEnum.adLockReadOnly)
         If Not rsTemp.EOF Then
-            ' Only non-null columns overwrite the form. A null column keeps whatever is already in
-            ' the field, so both the person group and the company group can end up filled.
-            If Not IsDBNull(rsTemp.Fields("COGNOME").Value) Then txtCOGNOME.Text = rsTemp.Fields("COGNOME").Value
-            If Not IsDBNull(rsTemp.Fields("NOME").Value) Then txtNOME.Text = rsTemp.Fields("NOME").Value
-            If Not IsDBNull(rsTemp.Fields("DATA_NASCITA").Value) Then txtDATA_NASCITA.Text = rsTemp.Fields("DATA_NASCITA").Value
-            If Not IsDBNull(rsTemp.Fields("COMUNE_NASCITA").Value) Then txtCOMUNE_NASCITA.Text = rsTemp.Fields("COMUNE_NASCITA").Value
-            If Not IsDBNull(rsTemp.Fields("PROVINCIA_NASCITA").Value) Then cmbPROVINCIA_NASCITA.SelectedValue = rsTemp.Fields("PROVINCIA_NASCITA").Value
-            If Not IsDBNull(rsTemp.Fields("STATO_ESTERO_DOMICILIO").Value) Then cmbSTATO_ESTERO_DOMICILIO.SelectedValue = rsTemp.Fields("STATO_ESTERO_DOMICILIO").Value
-            If Not IsDBNull(rsTemp.Fields("DENOMINAZIONE").Value) Then txtDENOMINAZIONE.Text = rsTemp.Fields("DENOMINAZIONE").Value
-            If Not IsDBNull(rsTemp.Fields("CITTA_SEDE_LEGALE").Value) Then txtCITTA_SEDE_LEGALE.Text = rsTemp.Fields("CITTA_SEDE_LEGALE").Value
-            If Not IsDBNull(rsTemp.Fields("STATO_ESTERO_SEDE_LEGALE").Value) Then cmbSTATO_ESTERO_SEDE_LEGALE.SelectedValue = rsTemp.Fields("STATO_ESTERO_SEDE_LEGALE").Value
-            If Not IsDBNull(rsTemp.Fields("INDIRIZZO_SEDE_LEGALE").Value) Then txtINDIRIZZO_SEDE_LEGALE.Text = rsTemp.Fields("INDIRIZZO_SEDE_LEGALE").Value
-            If Not IsDBNull(rsTemp.Fields("CODICE_IVA").Value) Then txtCODICE_IVA.Text = rsTemp.Fields("CODICE_IVA").Value
+            ' Non-null columns overwrite the form. A null column clears the field, so nothing from
+            ' a previously chosen record is kept.
+            If Not IsDBNull(rsTemp.Fields("COGNOME").Value) Then txtCOGNOME.Text = rsTemp.Fields("COGNOME").Value Else txtCOGNOME.Text = ""
+            If Not IsDBNull(rsTemp.Fields("NOME").Value) Then txtNOME.Text = rsTemp.Fields("NOME").Value Else txtNOME.Text = ""
+            If Not IsDBNull(rsTemp.Fields("DATA_NASCITA").Value) Then txtDATA_NASCITA.Text = rsTemp.Fields("DATA_NASCITA").Value Else txtDATA_NASCITA.Text = ""
+            If Not IsDBNull(rsTemp.Fields("COMUNE_NASCITA").Value) Then txtCOMUNE_NASCITA.Text = rsTemp.Fields("COMUNE_NASCITA").Value Else txtCOMUNE_NASCITA.Text = ""
+            If Not IsDBNull(rsTemp.Fields("PROVINCIA_NASCITA").Value) Then cmbPROVINCIA_NASCITA.SelectedValue = rsTemp.Fields("PROVINCIA_NASCITA").Value Else cmbPROVINCIA_NASCITA.SelectedValue = ""
+            If Not IsDBNull(rsTemp.Fields("STATO_ESTERO_DOMICILIO").Value) Then cmbSTATO_ESTERO_DOMICILIO.SelectedValue = rsTemp.Fields("STATO_ESTERO_DOMICILIO").Value Else cmbSTATO_ESTERO_DOMICILIO.SelectedValue = ""
+            If Not IsDBNull(rsTemp.Fields("DENOMINAZIONE").Value) Then txtDENOMINAZIONE.Text = rsTemp.Fields("DENOMINAZIONE").Value Else txtDENOMINAZIONE.Text = ""
+            If Not IsDBNull(rsTemp.Fields("CITTA_SEDE_LEGALE").Value) Then txtCITTA_SEDE_LEGALE.Text = rsTemp.Fields("CITTA_SEDE_LEGALE").Value Else txtCITTA_SEDE_LEGALE.Text = ""
+            If Not IsDBNull(rsTemp.Fields("STATO_ESTERO_SEDE_LEGALE").Value) Then cmbSTATO_ESTERO_SEDE_LEGALE.SelectedValue = rsTemp.Fields("STATO_ESTERO_SEDE_LEGALE").Value Else cmbSTATO_ESTERO_SEDE_LEGALE.SelectedValue = ""
+            If Not IsDBNull(rsTemp.Fields("INDIRIZZO_SEDE_LEGALE").Value) Then txtINDIRIZZO_SEDE_LEGALE.Text = rsTemp.Fields("INDIRIZZO_SEDE_LEGALE").Value Else txtINDIRIZZO_SEDE_LEGALE.Text = ""
+            If Not IsDBNull(rsTemp.Fields("CODICE_IVA").Value) Then txtCODICE_IVA.Text = rsTemp.Fields("CODICE_IVA").Value Else txtCODICE_IVA.Text = ""
         End If
 
         rsTemp.Close()
