@@ -104,6 +104,8 @@ Errore:
         ' statement, so the result stays True unless a later check sets it False.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
     End Function
 
