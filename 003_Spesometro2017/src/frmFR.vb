@@ -98,7 +98,7 @@ Public Class frmFR
         ' above 0.
         If txtIMPORTO.Value + txtIMPOSTA.Value <= 0 Then
             MsgBox("Campo 'Importo o Imposta' devono essere maggiori o diversi da 0.", vbExclamation, "Controllo")
-            txtPARTITA_IVA.Focus()
+            txtIMPORTO.Focus()
             ControllaDati = False
             Exit Function
         End If
