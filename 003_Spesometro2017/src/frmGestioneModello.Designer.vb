@@ -438,7 +438,7 @@ Partial Class frmGestioneModello
         '
         Me.txtCOMUNENASCITA.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.txtCOMUNENASCITA.Location = New System.Drawing.Point(108, 64)
-        Me.txtCOMUNENASCITA.MaxLength = 22
+        Me.txtCOMUNENASCITA.MaxLength = 40
         Me.txtCOMUNENASCITA.Name = "txtCOMUNENASCITA"
         Me.txtCOMUNENASCITA.Size = New System.Drawing.Size(600, 20)
         Me.txtCOMUNENASCITA.TabIndex = 8
