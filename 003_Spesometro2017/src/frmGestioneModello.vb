@@ -132,7 +132,6 @@ Public Class frmGestioneModello
                         If Not IsDBNull(Db_Locale.Fields("RS").Value) Then txtRS.Text = Db_Locale.Fields("RS").Value
                     End If
                 End If
-            End If
             If Not IsDBNull(Db_Locale.Fields("DDCodiceFiscale").Value) Then txtDDCodiceFiscale.Text = Db_Locale.Fields("DDCodiceFiscale").Value
             If Not IsDBNull(Db_Locale.Fields("DDCodiceCarica").Value) Then
                 If Db_Locale.Fields("DDCodiceCarica").Value <> "" Then cmbDDCodiceCarica.SelectedValue = Db_Locale.Fields("DDCodiceCarica").Value
@@ -155,6 +154,7 @@ Public Class frmGestioneModello
             If Not IsDBNull(Db_Locale.Fields("INTERMEDIARIOCF").Value) Then txtINTERMEDIARIOCF.Text = Db_Locale.Fields("INTERMEDIARIOCF").Value
             If Not IsDBNull(Db_Locale.Fields("INTERMEDIARIONCAF").Value) Then txtINTERMEDIARIONCAF.Text = Db_Locale.Fields("INTERMEDIARIONCAF").Value
             If Not IsDBNull(Db_Locale.Fields("INTERMEDIARIORS").Value) Then txtINTERMEDIARIORS.Text = Db_Locale.Fields("INTERMEDIARIORS").Value
+            End If
             Db_Locale.Close()
 
             Db_Locale.Open("SELECT TIPO_DATI FROM [AB_FRONTESPIZIO] WHERE CodiceAna='" & Replace(CodAnaAzienda, "'", "''") & "' AND TIPO_DATI='D'", Base, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -341,7 +341,7 @@ L0:     If GestioneERRORE(Err.Number, Err.Description, Me.Text & " frmGestioneMo
                             ControllaDati = False
                         Else
                             ' Text is compared numerically, so "000000" counts as zero.
-                            If txtPROTOCOLLO.Text = 0 Then
+                            If Val(txtPROTOCOLLO.Text) = 0 Then
                                 MsgBox("Campo protocollo non corretto.", vbOKOnly + vbExclamation, "Controllo")
                                 txtPROTOCOLLO.Focus()
                                 ControllaDati = False
