@@ -268,6 +268,10 @@ L0:
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " Importa", False) <> "N" Then
             Resume Next
         End If
+        If RegAnagraficheImportr.State = ADODB.ObjectStateEnum.adStateOpen Then RegAnagraficheImportr.Close()
+        If BaseAbaco IsNot Nothing AndAlso BaseAbaco.State = ADODB.ObjectStateEnum.adStateOpen Then BaseAbaco.Close()
+        If BaseMondoAbacoFatturazione IsNot Nothing AndAlso BaseMondoAbacoFatturazione.State = ADODB.ObjectStateEnum.adStateOpen Then BaseMondoAbacoFatturazione.Close()
+        If BaseMondoAbacoParcellazione IsNot Nothing AndAlso BaseMondoAbacoParcellazione.State = ADODB.ObjectStateEnum.adStateOpen Then BaseMondoAbacoParcellazione.Close()
     End Sub
 
     Private Sub cmdCreaNuova_Click(sender As Object, e As EventArgs) Handles cmdCreaNuova.Click
