@@ -55,6 +55,7 @@ Public Class frmImportaCSV
         ' The form stays disabled until the confirmation message has been closed.
         Me.Enabled = False
         Me.UseWaitCursor = True
+        Try
 
         ' Any existing file is deleted first. The writer below also opens with append set to
         ' False, so the new content always replaces the old.
@@ -524,8 +525,10 @@ Public Class frmImportaCSV
 
         MsgBox("Creazione file ultimata.", MsgBoxStyle.Information, "Crea file")
 
+        Finally
         Me.Enabled = True
         Me.UseWaitCursor = False
+        End Try
     End Sub
 
     Private Sub cmdImporta_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdImporta.Click
@@ -1265,8 +1268,12 @@ Public Class frmImportaCSV
 
         Exit Sub
 L0:
-        ' A reply of "N" leaves the sub right here, skipping the cleanup that follows the loop.
+        ' A reply of "N" restores the form state and leaves the sub, skipping the totals that follow the loop.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " cmdImporta_Click", False) <> "N" Then Resume Next
+        InsRigoDaImportazione = False
+        Me.Enabled = True
+        Me.UseWaitCursor = False
+        Me.Cursor = Cursors.Default
     End Sub
 
     ''' <summary>
