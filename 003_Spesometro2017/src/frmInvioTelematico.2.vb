@@ -98,10 +98,10 @@ ERRORE:
         ' of codes changes.
         rptcListaModelli.ClearItems()
 
-        ' A count of 1 means the query found no codes and only the blank entry exists, so the
-        ' selection stays blank and the grid stays empty.
-        If cmbCF.Items.Count = 1 Then
-            cmbCF.SelectedIndex = 0
+        ' A count of 2 means the query found exactly one code besides the blank entry, so that
+        ' code is selected and its grid is loaded.
+        If cmbCF.Items.Count = 2 Then
+            cmbCF.SelectedIndex = 1
 
             If Trim(cmbCF.SelectedValue) <> "" Then
                 RichiamaModelli()
