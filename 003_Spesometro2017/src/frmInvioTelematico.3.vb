@@ -378,6 +378,7 @@ Partial Public Class frmInvioTelematico
 							If MsgBox("File già esistente. Sovrascrivo?", vbQuestion Or vbYesNo Or vbDefaultButton2) = vbYes Then
 								File.Delete(sNomeCompletoFile)
 							Else
+								ChiudiInvio(SistemaSpaziTXT, rst, rstAPPOGGIO, rstAPPOGGIO2)
 								Exit Sub
 							End If
 						End If
@@ -2430,7 +2431,7 @@ Partial Public Class frmInvioTelematico
 		Me.Enabled = True
 
 		' For several files, the message shows X in place of the file number.
-		If TotInvii = 0 Then
+		If TotInvii <= 1 Then
 			MsgBox("Creazione file terminata. Nome file creato: POLIV2017_" & FormattaDataFile(FormatDateTime(Now, DateFormat.ShortDate)) & "_" & ProgrInvio & "_" & TotInvii & ".", vbInformation, Me.Text)
 		Else
 			MsgBox("Creazione file terminata. Creati " & TotInvii & " file con nome: POLIV2017_" & FormattaDataFile(FormatDateTime(Now, DateFormat.ShortDate)) & "_X_" & TotInvii & ".", vbInformation, Me.Text)
@@ -2449,11 +2450,24 @@ Partial Public Class frmInvioTelematico
 
 ERR_cmdTelematico:
 		' Resume Next continues with the statement after the one that failed. When GestioneERRORE
-		' returns "N", the sub ends here without the closing steps of the normal path.
+		' returns "N", the writer and recordsets are closed and the form re-enabled before the sub ends.
 		If GestioneERRORE(Err.Number, Err.Description, Me.Text & " cmdTelematico_Click", False) <> "N" Then
 			Resume Next
 		End If
+		ChiudiInvio(SistemaSpaziTXT, rst, rstAPPOGGIO, rstAPPOGGIO2)
 
+	End Sub
+
+	'Chiude il file e i recordset aperti e riattiva la form
+	Private Sub ChiudiInvio(ByVal sw As StreamWriter, ByVal ParamArray rs() As Recordset)
+		If sw IsNot Nothing Then sw.Close()
+		For Each r As Recordset In rs
+			If r IsNot Nothing AndAlso r.State <> ObjectStateEnum.adStateClosed Then r.Close()
+		Next
+		UseWaitCursor = False
+		Cursor = Cursors.Default
+		Me.lblAttesa.Visible = False
+		Me.Enabled = True
 	End Sub
 
 End Class
