@@ -412,10 +412,9 @@ Partial Public Class frmInvioTelematico
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
                         ' Each table's count is divided by the records-per-line factor used for
-                        ' that table, and the +0.5 makes a partial group count as one. CLng rounds
-                        ' halves to even, so exact multiples vary: 20 rows give 2.5 → 2, but 30
-                        ' rows give 3.5 → 4.
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 10 + 0.5)
+                        ' that table, and rounding up makes a partial group count as one: 30
+                        ' rows give 3, 31 rows give 4.
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 10))
                     End If
                     myRs.Close()
 
