@@ -45,7 +45,7 @@ Partial Public Class frmModello
                         optPeriodo2.Checked = False
                         optPeriodo1.Checked = True
                         ' The next month follows the last saved one, so "05" gives "06".
-                        udMese.Text = Format(CInt(RsPeriodi.Fields("MESE").Value) + 1, "00")
+                        udMese.Text = Format((CInt(RsPeriodi.Fields("MESE").Value) Mod 12) + 1, "00")
                         udTrimestre.Text = "04"
                     End If
                 End If
@@ -53,7 +53,7 @@ Partial Public Class frmModello
                 optPeriodo2.Checked = False
                 optPeriodo1.Checked = True
                 If IsNumeric(RsPeriodi.Fields("MESE").Value) Then
-                    udMese.Text = Format(CInt(RsPeriodi.Fields("MESE").Value) + 1, "00")
+                    udMese.Text = Format((CInt(RsPeriodi.Fields("MESE").Value) Mod 12) + 1, "00")
                     udTrimestre.Text = "04"
                 End If
             End If
