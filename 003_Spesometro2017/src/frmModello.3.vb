@@ -182,6 +182,7 @@ Partial Public Class frmModello
             Case "cmdModifica"
                 Dim rptC As Janus.Windows.GridEX.GridEX = rptcFA
                 Dim Row As GridEXRow
+                SvuotaDati()
                 Select Case tabModello.SelectedIndex
                     Case 1
                         rptC = rptcFA
@@ -346,11 +347,13 @@ Partial Public Class frmModello
                         End If
                 End Select
                 'Aggiorna il RIGO
-                AggiungiRiga(rptC, True, Dato(1), Dato(2), Dato(3), Dato(4), Dato(5), _
-                                    Dato(6), Dato(7), Dato(8), Dato(9), Dato(10), Dato(11), _
-                                    Dato(12), Dato(13), Dato(14), Dato(15), Dato(16), Dato(17), _
-                                    Dato(18), Dato(19), Dato(20), Dato(21), Dato(22), Dato(23), _
-                                    Dato(24), Dato(25))
+                If Dato(0) = "1" Then
+                    AggiungiRiga(rptC, True, Dato(1), Dato(2), Dato(3), Dato(4), Dato(5), _
+                                        Dato(6), Dato(7), Dato(8), Dato(9), Dato(10), Dato(11), _
+                                        Dato(12), Dato(13), Dato(14), Dato(15), Dato(16), Dato(17), _
+                                        Dato(18), Dato(19), Dato(20), Dato(21), Dato(22), Dato(23), _
+                                        Dato(24), Dato(25))
+                End If
             Case "cmdElimina"
                 Dim rptC As Janus.Windows.GridEX.GridEX = rptcFA
                 Select Case tabModello.SelectedIndex
@@ -503,7 +506,7 @@ Partial Public Class frmModello
                         rs.Open("SELECT * FROM AB_AZIENDE WHERE CODICEANA='" & Replace(CodAnaAzienda, "'", "''") & "'", Base, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockReadOnly)
                         ' A Null tax code leaves IntermediarioCF empty, which later prevents the
                         ' commitment from being printed.
-                        If Not IsDBNull(rs.Fields("INTERMEDIARIOCF").Value) Then
+                        If Not rs.EOF AndAlso Not IsDBNull(rs.Fields("INTERMEDIARIOCF").Value) Then
                             IntermediarioCF = rs.Fields("INTERMEDIARIOCF").Value
                         End If
                         rs.Close()
@@ -527,7 +530,7 @@ Partial Public Class frmModello
                         End If
                     End If
                     objImpegnoATrasmettere = Nothing
-                    Cursor.Current = Cursors.WaitCursor
+                    Cursor.Current = Cursors.Default
                     Me.Enabled = True
                     Me.Refresh()
                 End If
