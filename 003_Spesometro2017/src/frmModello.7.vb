@@ -302,7 +302,7 @@ Partial Public Class frmModello
 
         ' The new ID exists only after Update. It must be in lblID before the detail sections,
         ' which key every inserted row and every DELETE on CLng(lblID.Text).
-        If lblID.Text = "" Then
+        If lblID.Text = "" OrElse CLng(lblID.Text) <> CLng(rsModello.Fields("ID").Value) Then
             lblID.Text = rsModello.Fields("ID").Value
         End If
 
@@ -956,6 +956,17 @@ LblErrore:
         ' With any result other than "N", execution continues right after the failing statement;
         ' with "N" the routine ends here.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " Salva", False) <> "N" Then Resume Next
+
+        If rsModello.State = ObjectStateEnum.adStateOpen Then
+            If rsModello.EditMode <> EditModeEnum.adEditNone Then rsModello.CancelUpdate()
+            rsModello.Close()
+        End If
+
+        Me.Cursor = Cursors.Default
+        Me.Enabled = True
+
+        stbPanelLeftTempo.Visible = False
+        pgbTempo.Visible = False
 
 
     End Sub
