@@ -375,17 +375,18 @@ gesError:
     Sub EsportaCSVJanus(ByVal Lista As Janus.Windows.GridEX.GridEX, ByVal NomeQuadro As String)
         On Error GoTo gesError
 
+        Dim fStream As FileStream = Nothing
         Dim savFile As New SaveFileDialog
         savFile.FileName = NomeQuadro
         savFile.DefaultExt = "xml"
-        savFile.Filter = "file dati xml|*xml"
+        savFile.Filter = "file dati xml|*.xml"
         If savFile.ShowDialog = Windows.Forms.DialogResult.OK Then
 
             ' The one exporter component is reused, so its grid and sheet name must be set again
             ' on every call.
             GridEXExporterQuadro.GridEX = Lista
             GridEXExporterQuadro.SheetName = NomeQuadro
-            Dim fStream As New FileStream(savFile.FileName, System.IO.FileMode.Create)
+            fStream = New FileStream(savFile.FileName, System.IO.FileMode.Create)
             GridEXExporterQuadro.Export(fStream)
             fStream.Close()
             fStream.Dispose()
@@ -398,6 +399,7 @@ gesError:
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " EsportaCSVJanus", False) <> "N" Then
             Resume Next
         End If
+        If fStream IsNot Nothing Then fStream.Close()
 
     End Sub
 
