@@ -841,12 +841,12 @@ ProxTU:
                     ' Person and legal entity are alternatives here too. A row with both groups
                     ' filled, or with neither, gets one message.
                     If Trim(.Item("COGNOME") + .Item("NOME") + .Item("DATA_NASCITA") + .Item("COMUNE_NASCITA") + .Item("PROVINCIA_NASCITA") + .Item("STATO_ESTERO_DOMICILIO")) <> "" And
-                        Trim(.Item("DENOMINAZIONE") + .Item("CITTA_SEDE_LEGALE") + .Item("STATO_ESTERO_SEDE_LEGALE")) <> "" Then
+                        Trim(.Item("DENOMINAZIONE") + .Item("CITTA_SEDE_LEGALE") + .Item("INDIRIZZO_SEDE_LEGALE") + .Item("STATO_ESTERO_SEDE_LEGALE")) <> "" Then
                         CreaLog("SE record " & intIdx0 + 1 & " - " & "Indicare o solo i dati della persona fisica o solo i dati della persona giuridica (i campi sono alternativi).")
                     End If
 
                     If Trim(.Item("COGNOME") + .Item("NOME") + .Item("DATA_NASCITA") + .Item("COMUNE_NASCITA") + .Item("PROVINCIA_NASCITA") + .Item("STATO_ESTERO_DOMICILIO")) = "" And
-                        Trim(.Item("DENOMINAZIONE") + .Item("CITTA_SEDE_LEGALE") + .Item("STATO_ESTERO_SEDE_LEGALE")) = "" Then
+                        Trim(.Item("DENOMINAZIONE") + .Item("CITTA_SEDE_LEGALE") + .Item("INDIRIZZO_SEDE_LEGALE") + .Item("STATO_ESTERO_SEDE_LEGALE")) = "" Then
                         CreaLog("SE record " & intIdx0 + 1 & " - " & "Indicare i dati della persona fisica o i dati della persona giuridica (i campi sono alternativi).")
                     End If
 
@@ -917,6 +917,8 @@ errore:
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControlloFormule", False) <> "N" Then
             Resume Next
         End If
+        Me.Cursor = Cursors.Default
+        Me.Enabled = True
 
     End Sub
 #End Region
