@@ -159,6 +159,8 @@ errControllo:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
 
             Case Else
