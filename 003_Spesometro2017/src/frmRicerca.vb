@@ -135,6 +135,7 @@ Public Class frmRicerca
 						OneRow.Cells(2).Value = "Mensile"
 						OneRow.Cells(3).Value = "1"
 					End If
+					OneRow.Cells(4).Value = OneRow.Cells(1).Value & " " & OneRow.Cells(2).Value & " " & OneRow.Cells(3).Value
 					OneRow.EndEdit()
 
 					rs.MoveNext()
