@@ -20,6 +20,8 @@ Public Class frmSceltaModello
             optModello1.Checked = False
         End If
 
+        rs.Close()
+
         Exit Sub
 
 L0:
