@@ -174,6 +174,10 @@ ErrorHandler:
         ' statement.
         If (GestioneERRORE(Err.Number, Err.Description, Me.Text & " RiempiLista", False) <> "N") Then
             Resume Next
+        Else
+            If (aTemp.State <> ADODB.ObjectStateEnum.adStateClosed) Then aTemp.Close()
+            Cursor.Current = (Cursors.Default)
+            Me.Enabled = True
         End If
 
     End Sub
@@ -266,7 +270,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub txtDato_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtDato1.KeyPress, txtDato0.KeyPress
+    Private Sub txtDato_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtDato2.KeyPress, txtDato1.KeyPress, txtDato0.KeyPress
 
         AbilitaControlli(True)
 
