@@ -91,8 +91,8 @@ Partial Public Class clsModelloComunicazione2017
         MyDoc.ShowTextAt(386, 422, Dato(43))
 
         Try
-            MyDoc.ShowTextAt(144, 444, FormattaADestra(FormatNumber(Dato(44), 0), 30, ""))
-            MyDoc.ShowTextAt(282, 444, FormattaADestra(FormatNumber(Dato(45), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 444, Dato(44))
+            ScriviImporto(MyDoc, 282, 444, Dato(45))
         Catch ex As Exception
 
         End Try
@@ -122,8 +122,8 @@ Partial Public Class clsModelloComunicazione2017
         MyDoc.ShowTextAt(420, 626, Dato(65))
 
         Try
-            MyDoc.ShowTextAt(144, 646, FormattaADestra(FormatNumber(Dato(66), 0), 30, ""))
-            MyDoc.ShowTextAt(282, 646, FormattaADestra(FormatNumber(Dato(67), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 646, Dato(66))
+            ScriviImporto(MyDoc, 282, 646, Dato(67))
         Catch ex As Exception
 
         End Try
@@ -195,8 +195,8 @@ Partial Public Class clsModelloComunicazione2017
         MyDoc.ShowTextAt(418, 192, Dato(18))
 
         Try
-            MyDoc.ShowTextAt(144, 216, FormattaADestra(FormatNumber(Dato(19), 0), 30, ""))
-            MyDoc.ShowTextAt(277, 216, FormattaADestra(FormatNumber(Dato(20), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 216, Dato(19))
+            ScriviImporto(MyDoc, 277, 216, Dato(20))
         Catch ex As Exception
 
         End Try
@@ -221,8 +221,8 @@ Partial Public Class clsModelloComunicazione2017
         MyDoc.ShowTextAt(418, 376, Dato(37))
 
         Try
-            MyDoc.ShowTextAt(144, 396, FormattaADestra(FormatNumber(Dato(38), 0), 30, ""))
-            MyDoc.ShowTextAt(277, 396, FormattaADestra(FormatNumber(Dato(39), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 396, Dato(38))
+            ScriviImporto(MyDoc, 277, 396, Dato(39))
         Catch ex As Exception
 
         End Try
@@ -248,8 +248,8 @@ Partial Public Class clsModelloComunicazione2017
         MyDoc.ShowTextAt(418, 554, Dato(56))
 
         Try
-            MyDoc.ShowTextAt(144, 576, FormattaADestra(FormatNumber(Dato(57), 0), 30, ""))
-            MyDoc.ShowTextAt(277, 576, FormattaADestra(FormatNumber(Dato(58), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 576, Dato(57))
+            ScriviImporto(MyDoc, 277, 576, Dato(58))
         Catch ex As Exception
 
         End Try

@@ -52,23 +52,23 @@ Partial Public Class clsModelloComunicazione2017
         myPdfDoc.ShowTextAt(432, 96, Dato(6))
         myPdfDoc.ShowTextAt(543, 96, Dato(7))
 
-        ' FormatNumber throws on a non-numeric value. The rest of this block is then skipped,
-        ' while amounts already drawn stay on the page.
+        ' Each amount is written on its own, so a non-numeric value leaves only its own box
+        ' empty.
         Try
             'B.1-C.1
-            myPdfDoc.ShowTextAt(136, 144, FormattaADestra(FormatNumber(Dato(8), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 144, FormattaADestra(FormatNumber(Dato(9), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 144, FormattaADestra(FormatNumber(Dato(10), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 144, Dato(8))
+            ScriviImporto(myPdfDoc, 296, 144, Dato(9))
+            ScriviImporto(myPdfDoc, 450, 144, Dato(10))
             'B.2-C.2
-            myPdfDoc.ShowTextAt(136, 180, FormattaADestra(FormatNumber(Dato(11), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 180, FormattaADestra(FormatNumber(Dato(12), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 180, Dato(11))
+            ScriviImporto(myPdfDoc, 450, 180, Dato(12))
             'B.3-C.3
-            myPdfDoc.ShowTextAt(136, 230, FormattaADestra(FormatNumber(Dato(13), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 230, FormattaADestra(FormatNumber(Dato(14), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 230, FormattaADestra(FormatNumber(Dato(15), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 230, Dato(13))
+            ScriviImporto(myPdfDoc, 296, 230, Dato(14))
+            ScriviImporto(myPdfDoc, 450, 230, Dato(15))
             'B.4-C.4
-            myPdfDoc.ShowTextAt(136, 266, FormattaADestra(FormatNumber(Dato(16), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 266, FormattaADestra(FormatNumber(Dato(17), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 266, Dato(16))
+            ScriviImporto(myPdfDoc, 450, 266, Dato(17))
         Catch ex As Exception
         End Try
 
@@ -98,19 +98,19 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
             'A1-B1-C1
-            myPdfDoc.ShowTextAt(136, 372, FormattaADestra(FormatNumber(Dato(24), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 372, FormattaADestra(FormatNumber(Dato(25), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 372, FormattaADestra(FormatNumber(Dato(26), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 372, Dato(24))
+            ScriviImporto(myPdfDoc, 296, 372, Dato(25))
+            ScriviImporto(myPdfDoc, 450, 372, Dato(26))
             'A2-B2-C2
-            myPdfDoc.ShowTextAt(136, 408, FormattaADestra(FormatNumber(Dato(27), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 408, FormattaADestra(FormatNumber(Dato(28), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 408, Dato(27))
+            ScriviImporto(myPdfDoc, 450, 408, Dato(28))
             'A3-B3-C3
-            myPdfDoc.ShowTextAt(136, 456, FormattaADestra(FormatNumber(Dato(29), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 456, FormattaADestra(FormatNumber(Dato(30), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 456, FormattaADestra(FormatNumber(Dato(31), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 456, Dato(29))
+            ScriviImporto(myPdfDoc, 296, 456, Dato(30))
+            ScriviImporto(myPdfDoc, 450, 456, Dato(31))
             'A4-B4-C4
-            myPdfDoc.ShowTextAt(136, 492, FormattaADestra(FormatNumber(Dato(32), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 492, FormattaADestra(FormatNumber(Dato(33), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 492, Dato(32))
+            ScriviImporto(myPdfDoc, 450, 492, Dato(33))
         Catch ex As Exception
         End Try
 
@@ -139,19 +139,19 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
             'A1-B1
-            myPdfDoc.ShowTextAt(136, 600, FormattaADestra(FormatNumber(Dato(40), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 600, FormattaADestra(FormatNumber(Dato(41), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 600, FormattaADestra(FormatNumber(Dato(42), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 600, Dato(40))
+            ScriviImporto(myPdfDoc, 296, 600, Dato(41))
+            ScriviImporto(myPdfDoc, 450, 600, Dato(42))
             'A2-B2
-            myPdfDoc.ShowTextAt(136, 638, FormattaADestra(FormatNumber(Dato(43), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 638, FormattaADestra(FormatNumber(Dato(44), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 638, Dato(43))
+            ScriviImporto(myPdfDoc, 450, 638, Dato(44))
             'A3-B3
-            myPdfDoc.ShowTextAt(136, 684, FormattaADestra(FormatNumber(Dato(45), 0), 30, ""))
-            myPdfDoc.ShowTextAt(296, 684, FormattaADestra(FormatNumber(Dato(46), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 684, FormattaADestra(FormatNumber(Dato(47), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 684, Dato(45))
+            ScriviImporto(myPdfDoc, 296, 684, Dato(46))
+            ScriviImporto(myPdfDoc, 450, 684, Dato(47))
             'A4-B4
-            myPdfDoc.ShowTextAt(136, 720, FormattaADestra(FormatNumber(Dato(48), 0), 30, ""))
-            myPdfDoc.ShowTextAt(450, 720, FormattaADestra(FormatNumber(Dato(49), 0), 30, ""))
+            ScriviImporto(myPdfDoc, 136, 720, Dato(48))
+            ScriviImporto(myPdfDoc, 450, 720, Dato(49))
         Catch ex As Exception
         End Try
 

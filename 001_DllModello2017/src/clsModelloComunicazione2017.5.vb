@@ -67,14 +67,13 @@ Partial Public Class clsModelloComunicazione2017
 
         PDFFile.ShowTextAt(142, 120, Dato(14))
 
-        ' FormatNumber throws on an empty or non-numeric string. If the first amount fails, the
-        ' second is skipped too, and both amount fields of this row stay blank while the rest of
-        ' the page is still written. With 0 decimals, "1234.56" is printed rounded to a whole
-        ' number, grouped by the current culture.
+        ' FormatNumber throws on an empty or non-numeric string. Each amount is written on its
+        ' own, so only that amount field stays blank. With 0 decimals, "1234.56" is printed
+        ' rounded to a whole number, grouped by the current culture.
         Try
 
-            PDFFile.ShowTextAt(321, 120, FormattaADestra(FormatNumber(Dato(15), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 120, FormattaADestra(FormatNumber(Dato(16), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 120, Dato(15))
+            ScriviImporto(PDFFile, 452, 120, Dato(16))
         Catch ex As Exception
 
         End Try
@@ -111,8 +110,8 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
 
-            PDFFile.ShowTextAt(321, 204, FormattaADestra(FormatNumber(Dato(30), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 204, FormattaADestra(FormatNumber(Dato(31), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 204, Dato(30))
+            ScriviImporto(PDFFile, 452, 204, Dato(31))
         Catch ex As Exception
 
         End Try
@@ -149,8 +148,8 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
 
-            PDFFile.ShowTextAt(321, 286, FormattaADestra(FormatNumber(Dato(45), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 286, FormattaADestra(FormatNumber(Dato(46), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 286, Dato(45))
+            ScriviImporto(PDFFile, 452, 286, Dato(46))
         Catch ex As Exception
 
         End Try
@@ -187,8 +186,8 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
 
-            PDFFile.ShowTextAt(321, 372, FormattaADestra(FormatNumber(Dato(60), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 372, FormattaADestra(FormatNumber(Dato(61), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 372, Dato(60))
+            ScriviImporto(PDFFile, 452, 372, Dato(61))
         Catch ex As Exception
 
         End Try
@@ -225,8 +224,8 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
 
-            PDFFile.ShowTextAt(321, 457, FormattaADestra(FormatNumber(Dato(75), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 457, FormattaADestra(FormatNumber(Dato(76), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 457, Dato(75))
+            ScriviImporto(PDFFile, 452, 457, Dato(76))
         Catch ex As Exception
 
         End Try
@@ -263,8 +262,8 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
 
-            PDFFile.ShowTextAt(321, 540, FormattaADestra(FormatNumber(Dato(90), 0), 30, ""))
-            PDFFile.ShowTextAt(452, 540, FormattaADestra(FormatNumber(Dato(91), 0), 30, ""))
+            ScriviImporto(PDFFile, 321, 540, Dato(90))
+            ScriviImporto(PDFFile, 452, 540, Dato(91))
         Catch ex As Exception
 
         End Try

@@ -137,11 +137,11 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(474, 74, Dato(7))
         doc.ShowTextAt(505, 74, Dato(8))
 
-        ' Amounts sit about 22 points below their row. A bad first amount also leaves the second
+        ' Amounts sit about 22 points below their row. A bad first amount leaves only its own box
         ' blank.
         Try
-            doc.ShowTextAt(144, 96, FormattaADestra(FormatNumber(Dato(9), 0), 30, ""))
-            doc.ShowTextAt(268, 96, FormattaADestra(FormatNumber(Dato(10), 0), 30, ""))
+            ScriviImporto(doc, 144, 96, Dato(9))
+            ScriviImporto(doc, 268, 96, Dato(10))
         Catch ex As Exception
 
         End Try
@@ -165,8 +165,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(505, 136, Dato(17))
 
         Try
-            doc.ShowTextAt(144, 156, FormattaADestra(FormatNumber(Dato(18), 0), 30, ""))
-            doc.ShowTextAt(268, 156, FormattaADestra(FormatNumber(Dato(19), 0), 30, ""))
+            ScriviImporto(doc, 144, 156, Dato(18))
+            ScriviImporto(doc, 268, 156, Dato(19))
         Catch ex As Exception
 
         End Try
@@ -188,8 +188,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(505, 192, Dato(26))
 
         Try
-            doc.ShowTextAt(144, 216, FormattaADestra(FormatNumber(Dato(27), 0), 30, ""))
-            doc.ShowTextAt(268, 216, FormattaADestra(FormatNumber(Dato(28), 0), 30, ""))
+            ScriviImporto(doc, 144, 216, Dato(27))
+            ScriviImporto(doc, 268, 216, Dato(28))
         Catch ex As Exception
 
         End Try
@@ -211,8 +211,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(505, 254, Dato(35))
 
         Try
-            doc.ShowTextAt(144, 276, FormattaADestra(FormatNumber(Dato(36), 0), 30, ""))
-            doc.ShowTextAt(268, 276, FormattaADestra(FormatNumber(Dato(37), 0), 30, ""))
+            ScriviImporto(doc, 144, 276, Dato(36))
+            ScriviImporto(doc, 268, 276, Dato(37))
         Catch ex As Exception
 
         End Try
@@ -235,8 +235,8 @@ Partial Public Class clsModelloComunicazione2017
 
 
         Try
-            doc.ShowTextAt(144, 336, FormattaADestra(FormatNumber(Dato(45), 0), 30, ""))
-            doc.ShowTextAt(268, 336, FormattaADestra(FormatNumber(Dato(46), 0), 30, ""))
+            ScriviImporto(doc, 144, 336, Dato(45))
+            ScriviImporto(doc, 268, 336, Dato(46))
         Catch ex As Exception
 
         End Try
@@ -259,8 +259,8 @@ Partial Public Class clsModelloComunicazione2017
 
 
         Try
-            doc.ShowTextAt(144, 396, FormattaADestra(FormatNumber(Dato(54), 0), 30, ""))
-            doc.ShowTextAt(268, 396, FormattaADestra(FormatNumber(Dato(55), 0), 30, ""))
+            ScriviImporto(doc, 144, 396, Dato(54))
+            ScriviImporto(doc, 268, 396, Dato(55))
         Catch ex As Exception
 
         End Try
@@ -283,8 +283,8 @@ Partial Public Class clsModelloComunicazione2017
 
 
         Try
-            doc.ShowTextAt(144, 456, FormattaADestra(FormatNumber(Dato(63), 0), 30, ""))
-            doc.ShowTextAt(268, 456, FormattaADestra(FormatNumber(Dato(64), 0), 30, ""))
+            ScriviImporto(doc, 144, 456, Dato(63))
+            ScriviImporto(doc, 268, 456, Dato(64))
         Catch ex As Exception
 
         End Try
@@ -307,8 +307,8 @@ Partial Public Class clsModelloComunicazione2017
 
 
         Try
-            doc.ShowTextAt(144, 516, FormattaADestra(FormatNumber(Dato(72), 0), 30, ""))
-            doc.ShowTextAt(268, 516, FormattaADestra(FormatNumber(Dato(73), 0), 30, ""))
+            ScriviImporto(doc, 144, 516, Dato(72))
+            ScriviImporto(doc, 268, 516, Dato(73))
         Catch ex As Exception
 
         End Try
@@ -330,8 +330,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(505, 554, Dato(80))
 
         Try
-            doc.ShowTextAt(144, 576, FormattaADestra(FormatNumber(Dato(81), 0), 30, ""))
-            doc.ShowTextAt(268, 576, FormattaADestra(FormatNumber(Dato(82), 0), 30, ""))
+            ScriviImporto(doc, 144, 576, Dato(81))
+            ScriviImporto(doc, 268, 576, Dato(82))
         Catch ex As Exception
 
         End Try
@@ -353,8 +353,8 @@ Partial Public Class clsModelloComunicazione2017
         doc.ShowTextAt(505, 614, Dato(89))
 
         Try
-            doc.ShowTextAt(144, 638, FormattaADestra(FormatNumber(Dato(90), 0), 30, ""))
-            doc.ShowTextAt(268, 638, FormattaADestra(FormatNumber(Dato(91), 0), 30, ""))
+            ScriviImporto(doc, 144, 638, Dato(90))
+            ScriviImporto(doc, 268, 638, Dato(91))
         Catch ex As Exception
 
         End Try

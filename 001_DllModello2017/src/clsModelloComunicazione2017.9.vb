@@ -292,11 +292,10 @@ Partial Public Class clsModelloComunicazione2017
 
         vFilePdf.ShowTextAt(544, 194, Dato(21))
 
-        ' Both amounts share one Try. If Dato(22) is not numeric, Dato(23) is skipped as well,
-        ' even when it is valid.
+        ' Each amount is written on its own, so a non-numeric Dato(22) does not stop Dato(23).
         Try
-            vFilePdf.ShowTextAt(144, 228, FormattaADestra(FormatNumber(Dato(22), 0), 30))
-            vFilePdf.ShowTextAt(262, 228, FormattaADestra(FormatNumber(Dato(23), 0), 30))
+            ScriviImporto(vFilePdf, 144, 228, Dato(22))
+            ScriviImporto(vFilePdf, 262, 228, Dato(23))
         Catch ex As Exception
 
         End Try
@@ -331,8 +330,8 @@ Partial Public Class clsModelloComunicazione2017
         vFilePdf.ShowTextAt(544, 384, Dato(43))
 
         Try
-            vFilePdf.ShowTextAt(144, 420, FormattaADestra(FormatNumber(Dato(44), 0), 30))
-            vFilePdf.ShowTextAt(262, 420, FormattaADestra(FormatNumber(Dato(45), 0), 30))
+            ScriviImporto(vFilePdf, 144, 420, Dato(44))
+            ScriviImporto(vFilePdf, 262, 420, Dato(45))
         Catch ex As Exception
 
         End Try
@@ -367,8 +366,8 @@ Partial Public Class clsModelloComunicazione2017
         vFilePdf.ShowTextAt(544, 578, Dato(65))
 
         Try
-            vFilePdf.ShowTextAt(144, 612, FormattaADestra(FormatNumber(Dato(66), 0), 30))
-            vFilePdf.ShowTextAt(262, 612, FormattaADestra(FormatNumber(Dato(67), 0), 30))
+            ScriviImporto(vFilePdf, 144, 612, Dato(66))
+            ScriviImporto(vFilePdf, 262, 612, Dato(67))
         Catch ex As Exception
 
         End Try
