@@ -205,6 +205,8 @@ chErr:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = DialogResult.None
                 End If
             Case Else
                 Me.DialogResult = DialogResult.Cancel

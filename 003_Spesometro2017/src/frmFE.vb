@@ -210,6 +210,8 @@ Errore:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    DialogResult = Windows.Forms.DialogResult.None
                 End If
             ' Cancel leaves Dato untouched.
             Case Else

@@ -153,6 +153,8 @@ ErrDrive:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
             Case Else
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel

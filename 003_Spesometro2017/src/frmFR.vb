@@ -146,6 +146,8 @@ ChiterrApriForm:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
             Case Else
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel

@@ -187,6 +187,8 @@ Errore:
                     Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
             Case Else
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel

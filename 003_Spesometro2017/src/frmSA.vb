@@ -96,6 +96,8 @@ Errore:
                     Call Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
 
             Case Else

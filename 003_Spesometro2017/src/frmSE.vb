@@ -342,6 +342,8 @@ errTrap:
                     Call Salva()
                     Me.Close()
                     Me.Dispose()
+                Else
+                    Me.DialogResult = Windows.Forms.DialogResult.None
                 End If
             Case Else
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
