@@ -258,6 +258,8 @@ Errore:
         ' that failed.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
     End Function
 

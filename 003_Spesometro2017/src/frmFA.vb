@@ -186,6 +186,8 @@ chErr:
         ' check, and the result stays True unless an earlier step had already set it False.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
 
     End Function

@@ -186,10 +186,10 @@ Public Class frmFE
 
         Exit Function
 Errore:
-        ' With "N", the function returns the last value assigned to ControllaDati, which is True
-        ' unless a check had already failed. Resume Next continues with the statement after the
+        ' With "N", the data are refused. Resume Next continues with the statement after the
         ' failing one.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) = "N" Then
+            ControllaDati = False
             Exit Function
         Else
             Resume Next

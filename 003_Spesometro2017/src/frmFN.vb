@@ -135,6 +135,8 @@ Public Class frmFN
 ErrDrive:
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
 
         Exit Function

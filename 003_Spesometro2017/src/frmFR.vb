@@ -133,6 +133,8 @@ Public Class frmFR
 ChiterrApriForm:
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
     End Function
 

@@ -168,9 +168,9 @@ Public Class frmNE
         Return bDati
 Errore:
         ' Unless GestioneERRORE returns "N", execution resumes at the line after the one that
-        ' failed. Otherwise bDati is returned as it stands, which is True if no check had set it
-        ' to False yet.
+        ' failed. Otherwise the data are refused.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then Resume Next
+        bDati = False
         Return bDati
     End Function
 

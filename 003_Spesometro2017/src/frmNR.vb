@@ -138,9 +138,10 @@ Public Class frmNR
 
         Exit Function
 errControllo:
-        ' Any result other than "N" resumes at the statement after the failing one. "N" leaves
-        ' with ControllaDati still True unless a check had already set it False.
+        ' Any result other than "N" resumes at the statement after the failing one. "N" refuses
+        ' the data.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then Resume Next
+        ControllaDati = False
         Exit Function
     End Function
 

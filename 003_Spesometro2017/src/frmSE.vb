@@ -319,9 +319,11 @@ Public Class frmSE
 
         Exit Function
 errTrap:
-        ' An "N" answer ends the function with whatever value ControllaDati holds at that point.
+        ' An "N" answer refuses the data.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
     End Function
 

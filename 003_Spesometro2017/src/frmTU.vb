@@ -139,6 +139,8 @@ Errore:
         ' result still True.
         If GestioneERRORE(Err().Number, Err().Description, Me.Text & " ControllaDati", False) <> "N" Then
             Resume Next
+        Else
+            ControllaDati = False
         End If
 
     End Function
