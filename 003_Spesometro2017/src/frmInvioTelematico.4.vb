@@ -421,63 +421,63 @@ Partial Public Class frmInvioTelematico
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM FA WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 3 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 3))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM FE WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 6 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 6))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM FN WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 3 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 3))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM FR WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 6 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 6))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM NE WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 10 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 10))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM NR WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 10 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 10))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM SA WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 10 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 10))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM SE WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 3 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 3))
                     End If
                     myRs.Close()
 
                     sSql = "SELECT COUNT (PROGRESSIVO) FROM TU WHERE ID=" & zID & ""
                     myRs.Open(sSql, Base, 1, 1)
                     If myRs.Fields(0).Value > 0 Then
-                        NRecordDIV10 = NRecordDIV10 + CLng(myRs.Fields(0).Value / 3 + 0.5)
+                        NRecordDIV10 = NRecordDIV10 + CLng(Math.Ceiling(CDbl(myRs.Fields(0).Value) / 3))
                     End If
                     myRs.Close()
 
