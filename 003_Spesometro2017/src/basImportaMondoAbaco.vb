@@ -1311,7 +1311,13 @@ ERR_ImportaAggregati:
         If GestioneERRORE(Err.Number, Err.Description, "Importazione dati dettaglio Abaco", False) <> "N" Then
             Resume Next
         End If
-
+        basModulo.InsRigoDaImportazione = False
+        frmModello.stbPanelLeftTempo.Visible = False
+        frmModello.pgbTempo.Visible = False
+        frmModello.Enabled = True
+        frmModello.UseWaitCursor = False
+        frmModello.Cursor = Cursors.Default
+        BaseMondoAbacoFatturazione.Close()
 
     End Sub
     ''' <summary>

@@ -1303,6 +1303,7 @@ Errore:
 
       Else
         If Not AnaEsteraNoBL_e_NoIntra(rs.Fields("CODICEANA").Value, "F") Then
+          SvuotaDato()
           Dim PIVAAnag As String = PIVAAna(CodAnaAzienda, "F")
 
           Dim IMPONIBILE As Long = 0
@@ -1751,7 +1752,7 @@ Errore:
     frmModello.CalcolaTotali(rpt)
 
     ' This sets the import flag back to False and restores the form, the cursor and the progress
-    ' bar. It happens only on the normal path.
+    ' bar, as the error handler does when the import is not resumed.
     InsRigoDaImportazione = False
 
     frmModello.stbPanelLeftTempo.Visible = False
@@ -1778,6 +1779,13 @@ Errore:
     If GestioneERRORE(Err.Number, Err.Description, "Importazione dati dettaglio Mondo Abaco Parc", False) <> "N" Then
       Resume Next
     End If
+    InsRigoDaImportazione = False
+    frmModello.stbPanelLeftTempo.Visible = False
+    frmModello.pgbTempo.Visible = False
+    frmModello.Enabled = True
+    frmModello.UseWaitCursor = False
+    frmModello.Cursor = Cursors.Default
+    BaseMondoAbacoParcellazione.Close()
 
   End Sub
 
