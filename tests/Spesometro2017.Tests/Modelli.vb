@@ -91,6 +91,16 @@ Public Class Modelli
         Riga(Of frmFR)(f, 7, Sub(d) d.txtIMPORTO.Value = 100)
         Assert.Equal(0, f.rptcFR.RowCount)
         Assert.Contains("Campo 'Partita IVA' obbligatorio.", Messaggi)
+        ' Cancel answered Yes (save first) whose check fails keeps the form open.
+        Quando(Of frmFR)(Sub(d)
+                             d.txtIMPORTO.Value = 100
+                             Rispondi(DialogResult.Yes)
+                             Premi(d, "cmdCancel")
+                             Assert.Equal(DialogResult.None, d.DialogResult)
+                             Rispondi(DialogResult.No) : Premi(d, "cmdCancel")
+                         End Sub)
+        Comando(f, "cmdInserisci")
+        Assert.Equal(0, f.rptcFR.RowCount)
         Riga(Of frmFR)(f, 7, Sub(d)
                                  d.txtPARTITA_IVA.Text = "00000010215" : d.txtDATA_DOC.Text = "03/05/2016" : d.txtDATA_REG.Text = "03/05/2016"
                                  d.txtIMPORTO.Value = 1000000 : d.txtIMPOSTA.Value = 220000
@@ -256,6 +266,8 @@ Public Class Modelli
                                     End Sub)
         Quando(Of frmRicerca)(Sub(r)
                                   Assert.Equal("05", r.rptcListaCerca.GetDataRows()(0).Cells("Periodo").Text)
+                                  r.txtFiltro.Text = "mensile 05"
+                                  Assert.Equal(1, r.rptcListaCerca.RowCount)
                                   DoppioClic(r.rptcListaCerca, 0)
                               End Sub)
         f = Apri("SE")

@@ -56,10 +56,13 @@ Public Class Stampa
         Chiudi()
     End Sub
 
-    ' Two commitment pages with the intermediary and the company, the cover, the totals (FA001, SA002).
+    ' Two commitment pages with the intermediary and the company, the cover, the totals (FA001, SA002); the
+    ' company has no e-mail, phone, fax or person's data (NULL).
     <Fact>
     Public Sub StampaImpegno()
-        Dim p = Stampa(Modello(), "cmdStampaImpegno", "impegnoatrasmettere.pdf")
+        Dim f = Modello()
+        Esegui("UPDATE AB_AZIENDE SET EMAIL=NULL, TELEFONO=NULL, FAX=NULL, COGNOME=NULL, NOME=NULL, COMUNENASCITA=NULL, PROVINCIANASCITA=NULL")
+        Dim p = Stampa(f, "cmdStampaImpegno", "impegnoatrasmettere.pdf")
         Assert.Equal(5, p.Length)
         For i = 0 To 1
             Assert.Equal("Studio Rossi RSSMRA80A01H501U 00000 Modello di Comunicazione Polivalente 2016 Alfa srl 01234567897 15/02/2017", p(i))

@@ -306,7 +306,8 @@ Public Class Trasferimenti
         Return Moduli.frmInvioTelematico
     End Function
 
-    ' The list by intermediary, with and without the filings already sent, and by taxpayer; then its print preview.
+    ' The list by intermediary (the only one picked at once), with and without the filings already sent, and by
+    ' taxpayer; then its print preview.
     <Fact>
     Public Sub ElencoTelematico()
         Dim Ripristina = Imposta(Aggiornamento.Concat({"Spesometro2017|Costanti|LimiteRecordXFile"}).ToArray())
@@ -314,6 +315,7 @@ Public Class Trasferimenti
             Dim t = ApriInvio()
             Assert.True(t.Visible)
             Dim Elenco = Function() t.rptcListaModelli.GetDataRows().Select(Function(r) CStr(r.Cells(1).Value) & " " & CStr(r.Cells(4).Value)).ToArray()
+            Assert.Equal({"1 Invio ordinario - Dati analitici"}, Elenco())
             t.cmbCF.SelectedValue = "RSSMRA80A01H501U"
             Assert.Equal({"1 Invio ordinario - Dati analitici"}, Elenco())
             t.chkModelliInviati.Checked = True
