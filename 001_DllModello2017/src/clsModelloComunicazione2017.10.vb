@@ -51,17 +51,12 @@ Partial Public Class clsModelloComunicazione2017
 
         Try
             ' FormatNumber throws on a non-numeric value, including an empty string, and the Catch
-            ' is silent. Each amount of the pair has its own Try, so a failing value leaves only
-            ' its own box blank. FormatNumber(x, 0) rounds to whole units using the
+            ' is silent. Each amount of the pair is written on its own, so a failing value leaves
+            ' only its own box blank. FormatNumber(x, 0) rounds to whole units using the
             ' current culture's grouping, e.g. "12345.6" becomes "12.346" under an Italian
             ' culture.
-            MyDoc.ShowTextAt(144, 240, FormattaADestra(FormatNumber(Dato(22), 0), 30, ""))
-        Catch ex As Exception
-
-        End Try
-
-        Try
-            MyDoc.ShowTextAt(282, 240, FormattaADestra(FormatNumber(Dato(23), 0), 30, ""))
+            ScriviImporto(MyDoc, 144, 240, Dato(22))
+            ScriviImporto(MyDoc, 282, 240, Dato(23))
         Catch ex As Exception
 
         End Try

@@ -67,11 +67,8 @@ Partial Public Class clsModelloComunicazione2017
         ' first amount fails, the second is still placed, and the page still gets written. With
         ' 0 decimals the value is rounded and grouped according to the current culture.
         Try
-            oDoc.ShowTextAt(134, 120, FormattaADestra((FormatNumber((Dato(11)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 120, FormattaADestra((FormatNumber((Dato(12)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 120, Dato(11))
+            ScriviImporto(oDoc, 266, 120, Dato(12))
         Catch ex As Exception
 
         End Try
@@ -98,11 +95,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 182, Dato(20))
         oDoc.ShowTextAt(410, 182, Dato(21))
         Try
-            oDoc.ShowTextAt(134, 206, FormattaADestra((FormatNumber((Dato(22)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 206, FormattaADestra((FormatNumber((Dato(23)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 206, Dato(22))
+            ScriviImporto(oDoc, 266, 206, Dato(23))
         Catch ex As Exception
 
         End Try
@@ -128,11 +122,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 266, Dato(31))
         oDoc.ShowTextAt(410, 266, Dato(32))
         Try
-            oDoc.ShowTextAt(134, 288, FormattaADestra((FormatNumber((Dato(33)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 288, FormattaADestra((FormatNumber((Dato(34)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 288, Dato(33))
+            ScriviImporto(oDoc, 266, 288, Dato(34))
         Catch ex As Exception
 
         End Try
@@ -158,11 +149,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 350, Dato(42))
         oDoc.ShowTextAt(410, 350, Dato(43))
         Try
-            oDoc.ShowTextAt(134, 370, FormattaADestra((FormatNumber((Dato(44)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 370, FormattaADestra((FormatNumber((Dato(45)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 370, Dato(44))
+            ScriviImporto(oDoc, 266, 370, Dato(45))
         Catch ex As Exception
 
         End Try
@@ -188,11 +176,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 434, Dato(53))
         oDoc.ShowTextAt(410, 434, Dato(54))
         Try
-            oDoc.ShowTextAt(134, 456, FormattaADestra((FormatNumber((Dato(55)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 456, FormattaADestra((FormatNumber((Dato(56)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 456, Dato(55))
+            ScriviImporto(oDoc, 266, 456, Dato(56))
         Catch ex As Exception
 
         End Try
@@ -218,11 +203,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 518, Dato(64))
         oDoc.ShowTextAt(410, 518, Dato(65))
         Try
-            oDoc.ShowTextAt(134, 540, FormattaADestra((FormatNumber((Dato(66)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 540, FormattaADestra((FormatNumber((Dato(67)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 540, Dato(66))
+            ScriviImporto(oDoc, 266, 540, Dato(67))
         Catch ex As Exception
 
         End Try
@@ -248,11 +230,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 602, Dato(75))
         oDoc.ShowTextAt(410, 602, Dato(76))
         Try
-            oDoc.ShowTextAt(134, 624, FormattaADestra((FormatNumber((Dato(77)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 624, FormattaADestra((FormatNumber((Dato(78)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 624, Dato(77))
+            ScriviImporto(oDoc, 266, 624, Dato(78))
         Catch ex As Exception
 
         End Try
@@ -278,11 +257,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 686, Dato(86))
         oDoc.ShowTextAt(410, 686, Dato(87))
         Try
-            oDoc.ShowTextAt(134, 708, FormattaADestra((FormatNumber((Dato(88)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 708, FormattaADestra((FormatNumber((Dato(89)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 708, Dato(88))
+            ScriviImporto(oDoc, 266, 708, Dato(89))
         Catch ex As Exception
 
         End Try
@@ -308,11 +284,8 @@ Partial Public Class clsModelloComunicazione2017
         oDoc.ShowTextAt(336, 770, Dato(97))
         oDoc.ShowTextAt(410, 770, Dato(98))
         Try
-            oDoc.ShowTextAt(134, 790, FormattaADestra((FormatNumber((Dato(99)), 0)), 30, ""))
-        Catch ex As Exception
-        End Try
-        Try
-            oDoc.ShowTextAt(266, 790, FormattaADestra((FormatNumber((Dato(100)), 0)), 30, ""))
+            ScriviImporto(oDoc, 134, 790, Dato(99))
+            ScriviImporto(oDoc, 266, 790, Dato(100))
         Catch ex As Exception
 
         End Try
