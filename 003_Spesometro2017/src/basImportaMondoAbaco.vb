@@ -125,8 +125,8 @@ Module basImportaMondoAbaco
                 Dato(2) = UCase(VBL(TogliSpazi(CFA_CLI), 16))
                 Dato(3) = ""
 
-                Dim Nfat As Long
-                Dim Nnot As Long
+                Dim NAttive As Long
+                Dim NPassive As Long
 
                 ' These totals are Long, but the Imponibile and Imposta values added to them are
                 ' not converted first. If those fields hold decimals, the running total is rounded
@@ -144,8 +144,8 @@ Module basImportaMondoAbaco
                 Dim TOT_Importo As Long
                 Dim TOT_IVA As Long
 
-                Nfat = 0
-                Nnot = 0
+                NAttive = 0
+                NPassive = 0
                 Imp_Fat = 0
                 Imp_Not = 0
                 IVA_Fat = 0
@@ -180,11 +180,11 @@ Module basImportaMondoAbaco
                         ' Type "2" sums into the note totals TOT_Not and TOT_IVA. Types 1 and 4
                         ' sum into the invoice totals Imp_Fat and IVA_Fat.
                         If rsFornAna.Fields("tipodoc").Value = "2" Then
-                            Nnot = Nnot + 1
+                            NPassive = NPassive + 1
                             TOT_Not = TOT_Not + rsFornAna.Fields("IMPONIBILE1").Value
                             TOT_IVA = TOT_IVA + rsFornAna.Fields("Imposta1").Value
                         Else
-                            Nfat = Nfat + 1
+                            NAttive = NAttive + 1
                             Imp_Fat = Imp_Fat + rsFornAna.Fields("IMPONIBILE1").Value
                             IVA_Fat = IVA_Fat + rsFornAna.Fields("Imposta1").Value
                         End If
@@ -299,11 +299,11 @@ Module basImportaMondoAbaco
                     If ConsideraOUT = True Then
                         FatturatoUnivoco2 = True
                         If rsFornAna.Fields("tipodoc").Value = "N" Then
-                            Nfat = Nfat + 1
+                            NAttive = NAttive + 1
                             Imp_Not = Imp_Not + rsFornAna.Fields("Imponibile1").Value
                             IVA_Not = IVA_Not + rsFornAna.Fields("Imposta1").Value
                         Else
-                            Nnot = Nnot + 1
+                            NPassive = NPassive + 1
                             TOT_Fat = TOT_Fat + rsFornAna.Fields("Imponibile1").Value
                             TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta1").Value
                         End If
@@ -394,8 +394,8 @@ Module basImportaMondoAbaco
                     ' ";". A negative total such as -150 is therefore written as 150. Counts are
                     ' cut to 4 characters, so 12345 documents become "1234". Amounts are cut to 9
                     ' characters, so 1234567890 becomes "123456789".
-                    Dato(4) = VBL(TogliSpazi(Nfat), 4)
-                    Dato(5) = VBL(TogliSpazi(Nnot), 4)
+                    Dato(4) = VBL(TogliSpazi(NAttive), 4)
+                    Dato(5) = VBL(TogliSpazi(NPassive), 4)
                     Dato(6) = ""
                     Dato(7) = VBL(TogliSpazi(Imp_Fat), 9)
                     Dato(8) = VBL(TogliSpazi(IVA_Fat), 9)
@@ -496,8 +496,8 @@ salta:
                 ' skipped, so this pass adds purchase-only rows without duplicating earlier ones.
                 If CercaCFPIVAInItem(Item, 1, Dato(1), 2, Dato(2)) Is Nothing Then
 
-                    Dim Nfat As Long
-                    Dim Nnot As Long
+                    Dim NAttive As Long
+                    Dim NPassive As Long
 
                     Dim Imp_Fat As Long
                     Dim Imp_Not As Long
@@ -510,8 +510,8 @@ salta:
                     Dim TOT_Importo As Long
                     Dim TOT_IVA As Long
 
-                    Nfat = 0
-                    Nnot = 0
+                    NAttive = 0
+                    NPassive = 0
                     Imp_Fat = 0
                     Imp_Not = 0
                     IVA_Fat = 0
@@ -544,11 +544,11 @@ salta:
                         If ConsideraOUT2 = True Then
                             FatturatoUnivoco2 = True
                             If rsFornAna.Fields("tipodoc").Value = "N" Then
-                                Nfat = Nfat + 1
+                                NAttive = NAttive + 1
                                 Imp_Not = Imp_Not + rsFornAna.Fields("Imponibile1").Value
                                 IVA_Not = IVA_Not + rsFornAna.Fields("Imposta1").Value
                             Else
-                                Nnot = Nnot + 1
+                                NPassive = NPassive + 1
                                 TOT_Fat = TOT_Fat + rsFornAna.Fields("Imponibile1").Value
                                 TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta1").Value
                             End If
@@ -639,8 +639,8 @@ salta:
 
                     If FatturatoUnivoco2 = True Then
                         ' ##############################################################################################################################
-                        Dato(4) = VBL(TogliSpazi(Nfat), 4)
-                        Dato(5) = VBL(TogliSpazi(Nnot), 4)
+                        Dato(4) = VBL(TogliSpazi(NAttive), 4)
+                        Dato(5) = VBL(TogliSpazi(NPassive), 4)
                         Dato(6) = ""
                         Dato(7) = VBL(TogliSpazi(Imp_Fat), 9)
                         Dato(8) = VBL(TogliSpazi(IVA_Fat), 9)
@@ -756,8 +756,8 @@ salta2:
                     Dato(13) = ""
                     Dato(14) = ""
 
-                    Dim Nfat As Long
-                    Dim Nnot As Long
+                    Dim NAttive As Long
+                    Dim NPassive As Long
 
                     Dim Imp_Fat As Long
                     Dim Imp_Not As Long
@@ -770,8 +770,8 @@ salta2:
                     Dim TOT_Importo As Long
                     Dim TOT_IVA As Long
 
-                    Nfat = 0
-                    Nnot = 0
+                    NAttive = 0
+                    NPassive = 0
                     Imp_Fat = 0
                     Imp_Not = 0
                     IVA_Fat = 0
@@ -802,11 +802,11 @@ salta2:
                         If ConsideraOUT = True Then
                             FatturatoUnivoco2 = True
                             If rsFornAna.Fields("tipodoc").Value = "2" Then
-                                Nnot = Nnot + 1
+                                NPassive = NPassive + 1
                                 TOT_Not = TOT_Not + rsFornAna.Fields("Imponibile1").Value
                                 TOT_IVA = TOT_IVA + rsFornAna.Fields("Imposta1").Value
                             Else
-                                Nfat = Nfat + 1
+                                NAttive = NAttive + 1
                                 Imp_Fat = Imp_Fat + rsFornAna.Fields("Imponibile1").Value
                                 IVA_Fat = IVA_Fat + rsFornAna.Fields("Imposta1").Value
                             End If
@@ -907,11 +907,11 @@ salta2:
                         If ConsideraOUT = True Then
                             FatturatoUnivoco2 = True
                             If rsFornAna.Fields("tipodoc").Value = "N" Then
-                                Nnot = Nnot + 1
+                                NPassive = NPassive + 1
                                 Imp_Not = Imp_Not + rsFornAna.Fields("Imponibile1").Value
                                 IVA_Not = IVA_Not + rsFornAna.Fields("Imposta1").Value
                             Else
-                                Nfat = Nfat + 1
+                                NAttive = NAttive + 1
                                 TOT_Fat = TOT_Fat + rsFornAna.Fields("Imponibile1").Value
                                 TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta1").Value
                             End If
@@ -1101,8 +1101,8 @@ salta4:
                     Dato(13) = ""
                     Dato(14) = ""
 
-                    Dim Nfat As Long
-                    Dim Nnot As Long
+                    Dim NAttive As Long
+                    Dim NPassive As Long
 
                     Dim Imp_Fat As Long
                     Dim Imp_Not As Long
@@ -1115,8 +1115,8 @@ salta4:
                     Dim TOT_Importo As Long
                     Dim TOT_IVA As Long
 
-                    Nfat = 0
-                    Nnot = 0
+                    NAttive = 0
+                    NPassive = 0
                     Imp_Fat = 0
                     Imp_Not = 0
                     IVA_Fat = 0
@@ -1153,11 +1153,11 @@ salta4:
                                 FatturatoUnivoco2 = True
 
                                 If rsFornAna.Fields("tipodoc").Value = "N" Then
-                                    Nnot = Nnot + 1
+                                    NPassive = NPassive + 1
                                     Imp_Not = Imp_Not + rsFornAna.Fields("Imponibile1").Value
                                     IVA_Not = IVA_Not + rsFornAna.Fields("Imposta1").Value
                                 Else
-                                    Nfat = Nfat + 1
+                                    NAttive = NAttive + 1
                                     TOT_Fat = TOT_Fat + rsFornAna.Fields("Imponibile1").Value
                                     TOT_Importo = TOT_Importo + rsFornAna.Fields("Imposta1").Value
                                 End If
