@@ -230,13 +230,6 @@ ERR_Conversioni:
     End Sub
 
 
-    Private Sub ChiudiRecordset(ByVal R As ADODB.Recordset)
-        If R.State = ADODB.ObjectStateEnum.adStateClosed Then Exit Sub
-        If R.EditMode <> ADODB.EditModeEnum.adEditNone Then R.CancelUpdate()
-        R.Close()
-    End Sub
-
-
     Private Sub Conversione()
 
     End Sub

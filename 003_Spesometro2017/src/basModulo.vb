@@ -375,6 +375,13 @@ Errore:
         End Try
     End Sub
 
+    ' Closes an open recordset, dropping an edit still pending (ADO refuses to close during one).
+    Public Sub ChiudiRecordset(ByVal R As ADODB.Recordset)
+        If R.State = ADODB.ObjectStateEnum.adStateClosed Then Exit Sub
+        If R.EditMode <> ADODB.EditModeEnum.adEditNone Then R.CancelUpdate()
+        R.Close()
+    End Sub
+
     Public Sub Aspetta(ByVal Secondi As Long)
 
         ' The value goes to Thread.Sleep unchanged, and Sleep counts milliseconds, so 1500 waits

@@ -957,10 +957,7 @@ LblErrore:
         ' with "N" the routine ends here.
         If GestioneERRORE(Err.Number, Err.Description, Me.Text & " Salva", False) <> "N" Then Resume Next
 
-        If rsModello.State = ObjectStateEnum.adStateOpen Then
-            If rsModello.EditMode <> EditModeEnum.adEditNone Then rsModello.CancelUpdate()
-            rsModello.Close()
-        End If
+        ChiudiRecordset(rsModello)
 
         Me.Cursor = Cursors.Default
         Me.Enabled = True
