@@ -10,8 +10,8 @@ Public Class frmImportaFile
     ''' <summary>
     ''' One collection per section holds the values taken from C and D records, with the number of
     ''' modules seen so far for that section. They are kept at form level because the records that
-    ''' fill them come before the E record that writes them out. Module numbers start at 1, so a
-    ''' count of 0 means the section had no values.
+    ''' fill them come before the E record that writes them out; each B record empties them. Module
+    ''' numbers start at 1, so a count of 0 means the section had no values.
     ''' </summary>
     Dim NquadroFA As New Collection, keyNquadroFA As Integer = 0
     Dim NquadroSA As New Collection, keyNquadroSA As Integer = 0
@@ -189,6 +189,19 @@ Public Class frmImportaFile
                                 For itx = 2 To 56
                                     txtRec(itx) = ""
                                 Next
+                                ' A B record starts a new group: what an earlier group collected was
+                                ' written by its own E record, or lost with an error, and is dropped.
+                                NquadroFA.Clear() : keyNquadroFA = 0 : ID_FA = 0
+                                NquadroSA.Clear() : keyNquadroSA = 0 : ID_SA = 0
+                                NquadroBL.Clear() : keyNquadroBL = 0 : ID_BL = 0
+                                NquadroFE.Clear() : keyNquadroFE = 0 : ID_FE = 0
+                                NquadroFR.Clear() : keyNquadroFR = 0 : ID_FR = 0
+                                NquadroNE.Clear() : keyNquadroNE = 0 : ID_NE = 0
+                                NquadroNR.Clear() : keyNquadroNR = 0 : ID_NR = 0
+                                NquadroDF.Clear() : keyNquadroDF = 0 : ID_DF = 0
+                                NquadroFN.Clear() : keyNquadroFN = 0 : ID_FN = 0
+                                NquadroSE.Clear() : keyNquadroSE = 0 : ID_SE = 0
+                                NquadroTU.Clear() : keyNquadroTU = 0 : ID_TU = 0
 
                                 ' All positions are 1-based columns of the fixed-width line, and
                                 ' every value is trimmed, so a field of spaces becomes "". For

@@ -132,7 +132,7 @@ Public Class Trasferimenti
 
     ' From frmInputAzienda's txtImportCEE: a file whose first record is not an A record is refused; a file of
     ' A, B, D, E, Z records becomes the company, the filing (sent) with its counters, and its FE rows; then a
-    ' type A filing with a C record for FA.
+    ' file with that group again and a type A group with a C record for FA.
     <Fact>
     Public Sub ImportaFileTelematico()
         Dim Ripristina = Imposta(Aggiornamento)
@@ -143,15 +143,15 @@ Public Class Trasferimenti
             Dim Aggregato = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".txt")
             File.WriteAllLines(Errato, {Record("B", 2, "01234567897")})
             Dim Slot = Function(Chiave As String, Dato As String) Chiave & Dato.PadLeft(16)
-            File.WriteAllLines(Buono, {
-                Record("A", 16, "NSP0001RSSMRA80A01H501U"),
+            Dim Dettaglio = {
                 Record("B", 2, "01234567897", 90, "100", 116, "01", 118, "00010000000", 130, "01234567897", 141, "620100", 316, "Gamma srl", 376, "2016"),
                 Record("D", 90, Slot("FE001001", "00000010215") & Slot("FE001007", "01022017") & Slot("FE001009", "F12") & Slot("FE001010", "1000") & Slot("FE001011", "220") &
                                 Slot("FE002001", "01234567897") & Slot("FE002010", "500")),
-                Record("E", 90, Slot("TA004001", "2")),
-                Record("Z", 16, "000000001")})
-            File.WriteAllLines(Aggregato, {Record("A", 16, "NSP0001RSSMRA80A01H501U"), Record("B", 2, "01234567897", 116, "10", 118, "10000000000", 130, "01234567897", 316, "Gamma srl", 376, "2016"),
-                Record("C", 90, Slot("FA001001", "00000010215") & Slot("FA001004", "3") & Slot("FA001007", "1000")), Record("E", 90, Slot("TA001001", "1"))})
+                Record("E", 90, Slot("TA004001", "2"))}
+            File.WriteAllLines(Buono, {Record("A", 16, "NSP0001RSSMRA80A01H501U")}.Concat(Dettaglio).Concat({Record("Z", 16, "000000001")}))
+            ' The second file holds two groups: the detailed one again, then the aggregate one, whose E writes only its own rows.
+            File.WriteAllLines(Aggregato, {Record("A", 16, "NSP0001RSSMRA80A01H501U")}.Concat(Dettaglio).Concat({Record("B", 2, "01234567897", 116, "10", 118, "10000000000", 130, "01234567897", 316, "Gamma srl", 376, "2016"),
+                Record("C", 90, Slot("FA001001", "00000010215") & Slot("FA001004", "3") & Slot("FA001007", "1000")), Record("E", 90, Slot("TA001001", "1"))}))
             Dim a = Moduli.frmInputAzienda
             a.Show()
             Attendi()
