@@ -1275,11 +1275,12 @@ Partial Public Class frmInvioTelematico
 
 						' When rows remain after nine NE slots, a second D record is written. It
 						' holds a single tenth slot coded NE010 and reuses the seven prefix fields
-						' still held in sCampiRecordA. Ten NE rows thus take two lines. y2 and
-						' totRecordC advance once for the pair, while NRecordScritto counts both
-						' lines before the split check.
+						' still held in sCampiRecordA, so it carries the same module number. Ten NE
+						' rows thus take two lines. y2 advances once for the pair, while
+						' totRecordC and NRecordScritto count both lines.
 						If rstAPPOGGIO2.EOF <> True Then
 							sTempRecord = ""
+							totRecordC = totRecordC + 1
 
 							For ff = 1 To 7
 								sTempRecord = sTempRecord & sCampiRecordA(ff)
